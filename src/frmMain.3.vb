@@ -49,6 +49,10 @@ Partial Public Class frmMain
         ' initialize the application context
         appState = ApplicationState.DOING_SOMETHING
 
+        ' join the tray icon to this window
+        AddHandler AppContext.appIcon.DoubleClick, AddressOf iconDblClick
+        AppContext.appIcon.ContextMenu = New ContextMenu(New MenuItem() {New MenuItem("Open", AddressOf mnuOpen_Click), New MenuItem("About", AddressOf mnuAbout_Click), New MenuItem("Buy", AddressOf mnuBuy_Click), New MenuItem("Enter License Key", AddressOf mnuUnlock_Click), New MenuItem("Exit", AddressOf mnuExit_Click)})
+
         ' set the default button span
         If Not myAPI.DemoMode Then
             ' In the full version the key link is hidden and the about link moves into its
@@ -62,6 +66,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub frmMain_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        RemoveHandler AppContext.appIcon.DoubleClick, AddressOf iconDblClick
+        AppContext.appIcon.ContextMenu = Nothing
     End Sub
 
     Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize

@@ -42,7 +42,7 @@ Partial Public Class frmMain
         Dim WinDir As String
         WinDir = Environment.GetEnvironmentVariable("WINDIR")
         WinDir = WinDir + "\"
-        If GetKernelModeProcesses.a() Then
+        If GetKernelModeProcesses.GetKernelModeProcesses() Then
             ' Get the list of loaded drivers
 
             Dim cDrivers As Integer = GetKernelModeProcesses.GetNumDrives()

@@ -11,7 +11,6 @@ Partial Public Class frmMain
 	Inherits System.Windows.Forms.Form
 #Region "Accessing Icons"
 	'Add System.Drawing instance to get the current icon for the file
-        Private Declare Function ExtractIcon Lib "shell32.dll" Alias "ExtractIconA" (ByVal hIcon As System.IntPtr, ByVal lpszExeFileName As String, ByVal nIconIndex As Integer) As System.IntPtr
 
 #End Region
 

@@ -14,7 +14,6 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     'properties dialog
-    Const SEE_MASK_INVOKEIDLIST = &HC
 
     Public Shared Sub ShowPropertiesDialog(ByVal Path As String)
         ' A path that does not exist does nothing and shows no message.
@@ -153,13 +152,18 @@ Partial Public Class frmMain
         Dim pathtemp2 As String
         Dim progDesc As String
         Dim temp2 As String
-        For Each mod1 As ProcessModule In Process.GetCurrentProcess.Modules
-            pathtemp = Replace(mod1.FileName, "\??\", "")
-            pathtemp2 = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
-            If InStr(pathtemp2, "Microsoft") = 0 And InStr(pathtemp2, "My Privacy Tools") = 0 And InStr(pathtemp2, "Hide-My-IP.com") = 0 And mod1.ModuleName <> "fsButton.dll" Then
-                temp2 = temp2 + mod1.FileName + ";"
-            End If
-        Next
+        ' A module without a file (Mono lists its assemblies as "[In Memory] name") ends this
+        ' loop, as it ends the module loops below.
+        Try
+            For Each mod1 As ProcessModule In Process.GetCurrentProcess.Modules
+                pathtemp = Replace(mod1.FileName, "\??\", "")
+                pathtemp2 = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
+                If InStr(pathtemp2, "Microsoft") = 0 And InStr(pathtemp2, "My Privacy Tools") = 0 And InStr(pathtemp2, "Hide-My-IP.com") = 0 And mod1.ModuleName <> "fsButton.dll" Then
+                    temp2 = temp2 + mod1.FileName + ";"
+                End If
+            Next
+        Catch ex As Exception
+        End Try
 
         Dim pros() As Process
         pros = Process.GetProcesses

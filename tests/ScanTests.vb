@@ -1,0 +1,67 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports AntiHacker
+
+Public Class ScanTests
+    Inherits UiTest
+    Implements IClassFixture(Of WebStandIn)
+
+    Private ReadOnly main As New frmMain()
+    Private ReadOnly self As ProcessModule = Process.GetCurrentProcess().MainModule
+
+    Public Sub New(ByVal web As WebStandIn)
+        WebRequest.DefaultWebProxy = web.Proxy
+        main.Show()
+    End Sub
+
+    <Fact>
+    Public Sub KeyloggerScanRatesEveryKernelModuleMissingOnDisk()
+        Dim modules As Integer
+        If File.Exists("/proc/modules") Then modules = File.ReadAllLines("/proc/modules").Length Else modules = Directory.GetDirectories("/sys/module").Length
+        Click(main.phbKeylogger)
+        Assert.Equal("Keylogger Scan Complete.", main.lblProgress.Text)
+        Assert.Equal(modules, main.lvMain.Items.Count)
+        Assert.All(main.lvMain.Items.Cast(Of ListViewItem), Sub(item)
+                                                                Assert.Equal(2, item.ImageIndex)
+                                                                Assert.Equal("Very High Risk", item.SubItems(2).Text)
+                                                            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionMonitorShowsLoopbackConnection()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Using client As New TcpClient("127.0.0.1", port)
+            Click(main.phbConnections)
+        End Using
+        listener.Stop()
+        Assert.Equal("Connect Scan Complete.", main.lblProgress.Text)
+        Assert.Contains(Rows(main.lvMain), Function(r) r(1) = "127.0.0.1" And r(2) = CStr(port) And r(3) = "Local Computer" And r(5) = self.FileName)
+    End Sub
+
+    <Fact>
+    Public Sub OpenPortCheckerShowsListeningPortWithProgramAndRisk()
+        Dim listener As New TcpListener(IPAddress.Loopback, 47001)
+        listener.Start()
+        Click(main.phbPorts)
+        listener.Stop()
+        Assert.Equal("Port Scan Complete.", main.lblProgress.Text)
+        Assert.Contains(Rows(main.lvMain), Function(r) r(0) = "47001" And r(1) = "Unknown Port" And r(2) = self.ModuleName And r(4) = "Medium Risk" And r(5) = self.FileName)
+    End Sub
+
+    <Fact>
+    Public Sub SuspiciousProgramScannerRatesSmallWindowlessProgram()
+        Dim sleeper As Process = Process.Start(New ProcessStartInfo("sleep", "30") With {.UseShellExecute = False})
+        Try
+            Click(main.phbPrograms)
+            Assert.Equal("Suspicious Program Scan Complete.", main.lblProgress.Text)
+            ' A program under 50000 bytes (3) without a window (2) and with no web hits is a Medium Risk.
+            Assert.Contains(Rows(main.lvMain), Function(r) r(0) = "sleep" And r(3) = "Medium Risk" And r(4) = sleeper.MainModule.FileName)
+        Finally
+            sleeper.Kill()
+        End Try
+    End Sub
+
+End Class
