@@ -22,7 +22,7 @@ Public Class frmAbout
         lblProduct.Text = Application.ProductName
         lblVersion.Location = New Point(88, 40)
         lblVersion.Size = New Size(280, 18)
-        lblVersion.Text = "Version " & Application.ProductVersion
+        lblVersion.Text = "Version " & My.Application.Info.Version.ToString()
         lblCopyright.Location = New Point(88, 62)
         lblCopyright.Size = New Size(280, 32)
         lblCopyright.Text = My.Application.Info.Copyright

@@ -15,7 +15,7 @@ Public Class key
         Label1.BackColor = Color.Transparent
         Label1.Location = New Point(12, 12)
         Label1.Size = New Size(360, 20)
-        Label1.Text = "Enter the license key that you received when you bought Anti Hacker:"
+        Label1.Text = "Enter your license key:"
         txtKey.Location = New Point(12, 38)
         txtKey.Size = New Size(360, 20)
         cmdOK.ButtonTheme = fsButton.fsButton.Themes.Theme5

@@ -81,7 +81,6 @@ Public Class ListButtonTests
         Click(main.phbSearch)
         row.Selected = True
         Click(main.phbSearch)
-        Assert.True(Pump(Function() Opened() <> ""))
         Assert.Equal({"Please Select One Item: Please select one item to search online for more information."}, messages)
         Assert.Equal("http://www.google.com/search?hl=en&q=%22port 47002%22" & vbLf, Opened())
     End Sub

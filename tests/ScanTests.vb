@@ -61,6 +61,7 @@ Public Class ScanTests
             Assert.Contains(Rows(main.lvMain), Function(r) r(0) = "sleep" And r(3) = "Medium Risk" And r(4) = sleeper.MainModule.FileName)
         Finally
             sleeper.Kill()
+            sleeper.WaitForExit()
         End Try
     End Sub
 

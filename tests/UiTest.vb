@@ -64,7 +64,12 @@ Public MustInherit Class UiTest
         steps.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(f) TypeOf f Is T And (typeName Is Nothing OrElse f.GetType().Name = typeName), Sub(f) action(DirectCast(f, T))))
     End Sub
 
+    ''' <summary>
+    ''' What the opener was asked to open, once it has reported and ended (a scan in the next
+    ''' test would otherwise find its process gone half-way).
+    ''' </summary>
     Protected Function Opened() As String
+        Pump(Function() File.ReadAllText(openedLog) <> "" And Process.GetProcessesByName("xdg-open").Length = 0)
         Return File.ReadAllText(openedLog)
     End Function
 

@@ -34,14 +34,18 @@ Public Class WebTests
     End Sub
 
     <Fact>
-    Public Sub KeyIsRefusedAndBadkeyOpens()
+    Public Sub RefusedKeyOpensBadkeyWhoseReactivateOpensVendorPageAndEnds()
         Dim form As New key()
         form.Show()
         form.txtKey.Text = "ABCD-1234"
         Click(form.cmdOK)
-        Assert.NotNull(OpenForm(Of badkey)())
+        Dim refused As badkey = OpenForm(Of badkey)()
+        Assert.True(refused.Visible)
         Assert.True(myAPI.DemoMode)
         Assert.Equal("", myAppSettings.getValue("ProductKey"))
+        Click(refused.cmdReact)
+        Assert.Equal("http://www.vendor.example/badkey.cgi?serial=ABCD-1234&hcode=" & vbLf, Opened())
+        Assert.True(refused.IsDisposed)
     End Sub
 
 End Class
