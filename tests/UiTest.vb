@@ -64,12 +64,8 @@ Public MustInherit Class UiTest
         steps.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(f) TypeOf f Is T And (typeName Is Nothing OrElse f.GetType().Name = typeName), Sub(f) action(DirectCast(f, T))))
     End Sub
 
-    ''' <summary>
-    ''' What the opener was asked to open, once it has reported and ended (a scan in the next
-    ''' test would otherwise find its process gone half-way).
-    ''' </summary>
     Protected Function Opened() As String
-        Pump(Function() File.ReadAllText(openedLog) <> "" And Process.GetProcessesByName("xdg-open").Length = 0)
+        Pump(Function() File.ReadAllText(openedLog) <> "")
         Return File.ReadAllText(openedLog)
     End Function
 
@@ -91,6 +87,9 @@ Public MustInherit Class UiTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' Under Mono a process that ends while a scan lists it breaks the scan, so the stand-ins
+        ' that the test started end before the next test.
+        Pump(Function() Process.GetProcessesByName("netstat").Length + Process.GetProcessesByName("xdg-open").Length = 0)
         watcher.Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
             f.Dispose()
