@@ -16,4 +16,4 @@ run:
 	dotnet build src -clp:ErrorsOnly
 	python3 stubs/web/server.py $(PORT) & server=$$!; \
 	http_proxy=http://127.0.0.1:$(PORT) $(PRELOAD) mono src/bin/Debug/net48/AntiHacker.exe; \
-	kill $$server
+	kill $$server 2>/dev/null || true

@@ -402,7 +402,10 @@ Partial Public Class frmMain
             item.SubItems.Add(CStr(myProcess.Id))
             Dim filen As String = System.IO.Path.GetFileNameWithoutExtension(mProcList)
             If filen = "" Then
-                filen = myProcess.ProcessName
+                Try
+                    filen = myProcess.ProcessName
+                Catch
+                End Try
             End If
 
             item.SubItems.Add(fullpath)

@@ -75,7 +75,10 @@ Partial Public Class frmMain
 
             objListItem.SubItems.Add(ProgCur.Id)
             Dim strExec As String = System.IO.Path.GetFileNameWithoutExtension(pCurrentProcessName)
-            If strExec = "" Then strExec = ProgCur.ProcessName
+            Try
+                If strExec = "" Then strExec = ProgCur.ProcessName
+            Catch
+            End Try
             objListItem.SubItems.Add(strExec)
             objListItem.SubItems.Add(programpath)
         Next
@@ -254,7 +257,10 @@ Partial Public Class frmMain
 
             objListItem.SubItems.Add(ProgCur.Id)
             Dim strExec As String = System.IO.Path.GetFileNameWithoutExtension(pCurrentPort)
-            If strExec = "" Then strExec = ProgCur.ProcessName
+            Try
+                If strExec = "" Then strExec = ProgCur.ProcessName
+            Catch
+            End Try
             objListItem.SubItems.Add(programpath) ' have to kept this as it is used to get the index number incase the process is closed
             objListItem.SubItems.Add(pCurrentPort)
         Next

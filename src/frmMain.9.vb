@@ -125,7 +125,10 @@ Partial Public Class frmMain
             peTopItem.SubItems.Add(CStr(p.Id))
             appicon2 = Path.GetFileNameWithoutExtension(appicon)
             If appicon2 = "" Then
-                appicon2 = p.ProcessName
+                Try
+                    appicon2 = p.ProcessName
+                Catch
+                End Try
             End If
             peTopItem.SubItems.Add(myD)
             peTopItem.SubItems.Add(appicon)

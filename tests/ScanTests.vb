@@ -29,15 +29,22 @@ Public Class ScanTests
     End Sub
 
     <Fact>
-    Public Sub ConnectionMonitorShowsLoopbackConnection()
+    Public Sub ConnectionMonitorShowsLoopbackConnectionWhileProgramsEnd()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        Using client As New TcpClient("127.0.0.1", port)
-            Click(main.phbConnections)
-        End Using
+        ' Keeps starting programs that end within 20 ms, so some end while the scan lists them.
+        Dim churn As Process = Process.Start(New ProcessStartInfo("sh", "-c ""while :; do sleep 0.01 & sleep 0.02; done""") With {.UseShellExecute = False})
+        Try
+            Using client As New TcpClient("127.0.0.1", port)
+                Click(main.phbConnections)
+            End Using
+        Finally
+            churn.Kill()
+        End Try
         listener.Stop()
         Assert.Equal("Connect Scan Complete.", main.lblProgress.Text)
+        Assert.True(main.Visible)
         Assert.Contains(Rows(main.lvMain), Function(r) r(1) = "127.0.0.1" And r(2) = CStr(port) And r(3) = "Local Computer" And r(5) = self.FileName)
     End Sub
 

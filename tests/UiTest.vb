@@ -87,9 +87,6 @@ Public MustInherit Class UiTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' Under Mono a process that ends while a scan lists it breaks the scan, so the stand-ins
-        ' that the test started end before the next test.
-        Pump(Function() Process.GetProcessesByName("netstat").Length + Process.GetProcessesByName("xdg-open").Length = 0)
         watcher.Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
             f.Dispose()

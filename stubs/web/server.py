@@ -54,4 +54,9 @@ class Proxy(BaseHTTPRequestHandler):
         self.wfile.write(data)
 
 
-ThreadingHTTPServer(('127.0.0.1', int(sys.argv[1])), Proxy).serve_forever()
+try:
+    server = ThreadingHTTPServer(('127.0.0.1', int(sys.argv[1])), Proxy)
+except OSError as error:
+    # A second `make run` finds the first one's stand-in on the port; that one serves both copies.
+    sys.exit(f'server.py: port {sys.argv[1]}: {error.strerror}; the stand-in already there serves')
+server.serve_forever()
