@@ -230,6 +230,7 @@ Partial Public Class frmMain
             oStringBuilder.Append(ChrW(iReadVal))
             iReadVal = oStreamReader.Read
         Loop
+        oProcess.Close()
     End Function
 
     Private Function iptohost(ByVal ip As String) As String
@@ -261,6 +262,7 @@ Partial Public Class frmMain
             oStringBuilder.Append(ChrW(iReadVal))
             iReadVal = oStreamReader.Read
         Loop
+        oProcess.Close()
 
     End Sub
 
@@ -285,6 +287,7 @@ Partial Public Class frmMain
 
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
 
         ' set the headings for the listview
         With lvMain
@@ -331,6 +334,7 @@ Partial Public Class frmMain
             If myicon <> IntPtr.Zero Then
                 theicon = Icon.FromHandle(myicon)
                 ImageList1.Images.Add(theicon)
+                DestroyIcon(myicon)
                 ' The new image is always the last one, so Count - 1 is its index; the tag
                 ' records the lvTemp row it belongs to.
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
@@ -406,7 +410,7 @@ Partial Public Class frmMain
                 Next
                 ' connections is a comma-joined list of remote addresses already shown, so
                 ' each remote address:port gets only one row.
-                If startFOUND And resultsaction(0) <> "" And InStr(connections, resultsaction(2)) = 0 Then
+                If startFOUND And resultsaction(0) <> "" And InStr("," & connections, "," & resultsaction(2) & ",") = 0 Then
                     ' Trim leaves the trailing carriage return from the vbLf split, so the
                     ' last character is cut: "1234" plus CR becomes "1234".
                     resultsaction(4) = Mid(resultsaction(4), 1, (Len(resultsaction(4))) - 1)
@@ -435,7 +439,8 @@ Partial Public Class frmMain
                             ' behind a selected row.
                             lvMain.Items(lvMain.Items.Count - 1).Tag = lvTemp.Items(p).SubItems(0).Text
 
-                            TempArray = Split(resultsaction(2), ":")
+                            ' The port follows the last colon; an IPv6 address such as "[::1]" loses its brackets.
+                            TempArray = {Mid(resultsaction(2), 1, InStrRev(resultsaction(2), ":") - 1).Trim("["c, "]"c), Mid(resultsaction(2), InStrRev(resultsaction(2), ":") + 1)}
                             connections = connections & resultsaction(2) & ","
                             Item.SubItems.Add(TempArray(0))
                             Item.SubItems.Add(TempArray(1))
@@ -522,6 +527,7 @@ Partial Public Class frmMain
         Application.DoEvents()
         Dim reader As StreamReader = System.IO.File.OpenText(file)
         Dim contents As String = reader.ReadToEnd
+        reader.Close()
 
         ' The match ignores case; no match returns False.
         If InStr(LCase(contents), LCase(thetext)) <> 0 Then Return True
@@ -542,6 +548,7 @@ Partial Public Class frmMain
                 Return contents
             End If
         End While
+        reader.Close()
     End Function
 
 End Class

@@ -6,9 +6,12 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Sub btnKeylogger_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnKeylogger.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        btnKeylogger.Enabled = False
         ' Clear listview's items.
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
 
         Dim item As ListViewItem
         Dim process As Process
@@ -97,7 +100,7 @@ Partial Public Class frmMain
                         item.SubItems.Add("Unknown")
                         item.SubItems.Add(founddriver)
                         Dim Thesource As String
-                        Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & driverPath.ToString)
+                        Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & Uri.EscapeDataString(driverPath.ToString))
 
                         ' InStr returns a position, and any nonzero Integer converts to True,
                         ' so a bare InStr acts like "<> 0". GetPageHTTP returns Nothing on
@@ -110,7 +113,7 @@ Partial Public Class frmMain
                         End If
                         ' A name shorter than 5 characters ends here without a risk column.
                         If Len(driverPath.ToString) < 5 Then Continue For
-                        Thesource = GetPageHTTP("http://search.yahoo.com/search?p=%22" & foundinstall & "%22")
+                        Thesource = GetPageHTTP("http://search.yahoo.com/search?p=%22" & Uri.EscapeDataString(foundinstall) & "%22")
                         ' If the Yahoo page is at or below YahooFoundThreshhold, the item
                         ' keeps no risk column.
                         If Len(Thesource) <= YahooFoundThreshhold Then Continue For
@@ -139,7 +142,7 @@ Partial Public Class frmMain
                             End If
                             item.SubItems.Add(founddriver)
                             Dim Thesource As String
-                            Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & driverPath.ToString & "+%22" & CompanyName1 & "%22")
+                            Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & Uri.EscapeDataString(driverPath.ToString) & "+%22" & Uri.EscapeDataString(If(CompanyName1, "")) & "%22")
 
                             ' And binds tighter than Or. So the "writeup.jsp" test applies
                             ' only to the first domain, and the other two domains match on
@@ -154,7 +157,7 @@ Partial Public Class frmMain
                                 End If
                             Else
                                 If Len(driverPath.ToString) < 5 Then Continue For
-                                Thesource = GetPageHTTP("http://search.yahoo.com/search?p=%22" & foundinstall & "%22")
+                                Thesource = GetPageHTTP("http://search.yahoo.com/search?p=%22" & Uri.EscapeDataString(foundinstall) & "%22")
                                 If Len(Thesource) <= YahooFoundThreshhold Then Continue For
                                 If InStr(Thesource, "symantec.com") <> 0 And InStr(Thesource, "writeup.jsp") <> 0 Or InStr(Thesource, "vil.nai.com") <> 0 Or InStr(Thesource, "sophos.com") Then
                                     item.SubItems.Add("Confirmed High Risk")
@@ -197,6 +200,7 @@ Partial Public Class frmMain
             If myicon <> 0 Then
                 theicon = System.Drawing.Icon.FromHandle(myicon)
                 ImageList1.Images.Add(theicon)
+                DestroyIcon(myicon)
                 ' exenames is indexed by image index and holds 501 entries, indexes 0 to 500.
                 ' The image Tag records which lvTemp row the icon belongs to.
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
@@ -245,6 +249,9 @@ Partial Public Class frmMain
             If Not procstatus AndAlso Not theprocess.HasExited Then
                 Try
                     For Each module1 As ProcessModule In theprocess.Modules
+                        ' A module whose file or version can't be read is passed over, and the
+                        ' process's other modules are still scanned.
+                        Try
                         If Not theprocess.HasExited Then
 
                             Dim modFileName As String
@@ -280,7 +287,7 @@ Partial Public Class frmMain
                                         If InStr(dontscan, modFileName) = 0 Then
 
                                             Dim Thesource As String
-                                            Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & .ModuleName)
+                                            Thesource = GetPageHTTP("http://www.google.com/search?hl=en&q=" & Uri.EscapeDataString(.ModuleName))
                                             ' Module names shorter than 6 characters never count
                                             ' as confirmed from the Google hits.
                                             If Len(.ModuleName) >= 6 And (InStr(Thesource, "symantec.com") <> 0 Or InStr(Thesource, "vil.nai.com") <> 0 Or InStr(Thesource, "sophos.com")) Then
@@ -301,7 +308,7 @@ Partial Public Class frmMain
                                                 If Len(Thesource) < 8000 Then
                                                     item.SubItems.Add("Unknown Program")
                                                 ElseIf Len(Thesource) > 9000 Then
-                                                    Thesource = GetPageHTTP("http://search.yahoo.com/search?p=" & modFileName & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                                    Thesource = GetPageHTTP("http://search.yahoo.com/search?p=" & Uri.EscapeDataString(modFileName) & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                                     If InStr(Thesource, "symantec.com") <> 0 Or InStr(Thesource, "vil.nai.com") <> 0 Or InStr(Thesource, "sophos.com") <> 0 Then
                                                         MicrosoftFound = True
                                                         item.SubItems.Add("Confirmed High Risk")
@@ -331,11 +338,14 @@ Partial Public Class frmMain
                                 End If
                             End With
                         End If
+                        Catch
+                        End Try
                     Next
                 Catch RealProblem As Exception
                 End Try
             End If
         Next
+        btnKeylogger.Enabled = True
     End Sub
 
 
@@ -357,6 +367,10 @@ Partial Public Class frmMain
                 webResponse = DirectCast(myHttpWebRequest.GetResponse(), HttpWebResponse)
                 reader = New StreamReader(webResponse.GetResponseStream())
                 GetPageHTTP = reader.ReadToEnd()
+            Catch thewebexception As WebException
+                ' An error status still carries a response, which must be closed like any other.
+                webResponse = thewebexception.Response
+                Throw
             Catch thewebexception As Exception
                 Throw thewebexception
             Finally
@@ -368,6 +382,8 @@ Partial Public Class frmMain
     End Function
 
     Private Sub btnPorts_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPorts.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        btnPorts.Enabled = False
         Dim portdetails() As String
         ' The list is split on "TCP" followed by two spaces. A chunk is kept only if it is
         ' under 200 characters and splits on two spaces into exactly two parts.
@@ -395,6 +411,7 @@ Partial Public Class frmMain
         ' trailing "||".
         connections = Split(portstolookfor, "||")
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         With lvMain
             .Clear()
             .Columns.Clear()
@@ -433,6 +450,7 @@ Partial Public Class frmMain
             If myicon <> 0 Then
                 theicon = System.Drawing.Icon.FromHandle(myicon)
                 ImageList1.Images.Add(theicon)
+                DestroyIcon(myicon)
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
                 exenames(ImageList1.Images.Count - 1) = theprocessname
                 item = lvTemp.Items.Add(process.Id)
@@ -493,9 +511,9 @@ Partial Public Class frmMain
                     End If
                     If Line(i).StartsWith("PID") Then investigateit = True
                 Next
-                ' A row is used only when it has fields and its foreign address is not already
+                ' A row is used only when it has fields and its local address is not already
                 ' in connectionsshown. connectionsshown is a comma list of local addresses.
-                If investigateit And columns(0) <> "" And InStr(connectionsshown, columns(2)) = 0 Then
+                If investigateit And columns(0) <> "" And InStr("," & connectionsshown, "," & columns(1) & ",") = 0 Then
                     ' netstat prints a state only for TCP rows. A UDP row has four fields, so
                     ' its PID sits in columns(3) and is moved to columns(4).
                     If columns(4) = "" Then
@@ -507,9 +525,9 @@ Partial Public Class frmMain
                     columns(4) = Mid(columns(4), 1, Len(columns(4)) - 1)
                     For i = 0 To lvTemp.Items.Count - 1
                         Dim somestuff() As String
-                        ' The local address splits on ":" into address and port, so
-                        ' somestuff(1) is the port number.
-                        somestuff = Split(columns(1), ":")
+                        ' The local address after any "]" of an IPv6 address splits on ":"
+                        ' into address and port, so somestuff(1) is the port number.
+                        somestuff = Split(Mid(columns(1), InStrRev(columns(1), "]") + 1), ":")
                         connectionsshown = connectionsshown & columns(1) & ","
                         Dim theexe1 As String
                         theexe1 = lvTemp.Items(i).SubItems(2).Text
@@ -546,6 +564,7 @@ Partial Public Class frmMain
                 q = 0
             End If
         Next
+        btnPorts.Enabled = True
 
     End Sub
 End Class

@@ -12,6 +12,15 @@ Partial Public Class frmMain
 #Region "Accessing Icons"
 	'Add System.Drawing instance to get the current icon for the file
 
+    ''' <summary>
+    ''' Drops the program icons that an earlier scan added, so that a scan's icons start again
+    ''' after the designer's images and their indexes stay within its 501-slot path array.
+    ''' </summary>
+    Private Sub ClearProgramIcons()
+        Do While ImageList1.Images.Count > designerImages
+            ImageList1.Images.RemoveAt(designerImages)
+        Loop
+    End Sub
 #End Region
 
 
@@ -77,9 +86,12 @@ Partial Public Class frmMain
 
     ''suspicious scan
     Private Sub btnSuspicious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSuspicious.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        btnSuspicious.Enabled = False
         lvMain.Items.Clear()
         Dim thename As String
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         With lvMain
             .Clear()
             .Columns.Clear()
@@ -150,6 +162,7 @@ Partial Public Class frmMain
             Else
                 theicon = System.Drawing.Icon.FromHandle(myicon)
                 ImageList1.Images.Add(theicon)
+                DestroyIcon(myicon)
                 ' The Tag is set before the row is added below, so it equals the new row's index
                 ' in lvTemp.
                 ImageList1.Images.Item(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
@@ -196,10 +209,11 @@ Partial Public Class frmMain
 
 
                 Dim m As ProcessModule
-                ' An exception on any module ends the scan of this process's remaining modules.
-                ' Other processes still get scanned.
+                ' An exception on reading the modules ends the scan of this process; one on a
+                ' module passes over that module alone. Other processes still get scanned.
                 Try
                     For Each m In prc.Modules
+                        Try
                         If prc.HasExited = False Then
                             With m
                                 ' Keeps the form responsive between the slow web lookups.
@@ -245,14 +259,14 @@ Partial Public Class frmMain
 
                                     If InStr(allfiles, thepath) = 0 Then 'checks for duplication
 
-                                        Dim ekrankoeff As String
+                                        Dim ekrankoeff As String = ""
                                         ' %22 is an encoded double quote, so the publisher is
                                         ' searched as a phrase. With no publisher, nothing is
                                         ' appended.
-                                        If thecompanyname <> "" Then ekrankoeff = "+%22" & thecompanyname & "%22"
+                                        If thecompanyname <> "" Then ekrankoeff = "+%22" & Uri.EscapeDataString(thecompanyname) & "%22"
 
                                         Dim oldtext As String
-                                        oldtext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & .ModuleName & ekrankoeff)
+                                        oldtext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & Uri.EscapeDataString(.ModuleName) & ekrankoeff)
                                         If InStr(oldtext, "symantec.com") <> 0 Or InStr(oldtext, "vil.nai.com") <> 0 Or InStr(oldtext, "sophos.com") <> 0 Then
                                             bgoogled = True
 
@@ -276,7 +290,7 @@ Partial Public Class frmMain
                                         ' from the checks and the first search alone never exceed
                                         ' 13.
                                         If riskfactor < 10 Then
-                                            oldtext = GetPageHTTP("http://search.yahoo.com/search?p=" & thepath & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                            oldtext = GetPageHTTP("http://search.yahoo.com/search?p=" & Uri.EscapeDataString(thepath) & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                             If InStr(oldtext, "symantec.com") <> 0 Or InStr(oldtext, "vil.nai.com") <> 0 Or InStr(oldtext, "sophos.com") <> 0 Then
                                                 bopenedinNAV = True
                                                 riskfactor = riskfactor + 7
@@ -330,6 +344,8 @@ Partial Public Class frmMain
                                 End If
                             End With
                         End If
+                        Catch
+                        End Try
                     Next
                 Catch ehh As Exception
 
@@ -337,6 +353,7 @@ Partial Public Class frmMain
 
             End If
         Next prc
+        btnSuspicious.Enabled = True
     End Sub
 
     

@@ -11,19 +11,9 @@ Partial Public Class frmMain
         ' been looked up yet.
         Dim cach As String = globals.myAppSettings.getValue(theip)
         Dim pcountry, pregion, Area, tmp, page As String
-        Dim m() As String
         If cach <> "" Then
-            ' Cached text splits on ", " into city, region and country. With fewer parts the later
-            ' fields stay Nothing, which & turns into empty text.
-            m = Split(cach, ", ")
-            Try
-                Area = m(0)
-                pregion = m(1)
-                pcountry = m(2)
-            Catch ex As Exception
-
-            End Try
-            Return Area & ", " & pregion & ", " & pcountry
+            ' The cached text is the result as it was first returned, in whichever of its forms.
+            Return cach
         End If
 
         page = GetPageHTTP("http://www.ip-adress.com/?_iq_=" & theip)
@@ -37,10 +27,13 @@ Partial Public Class frmMain
             tmp = Trim(Mid(tmp, 1, InStr(tmp, "</font></td>") - 1))
             Area = tmp
 
-            tmp = Mid(page, InStr(page, "address state:</font></th>"), 150)
-            tmp = Mid(tmp, 9 + InStr(tmp, "size=""2"""), 50)
-            tmp = Trim(Mid(tmp, 1, InStr(tmp, "</font></td>") - 1))
-            pregion = tmp
+            ' A reply without the state label leaves the region empty.
+            If InStr(page, "address state:</font></th>") > 0 Then
+                tmp = Mid(page, InStr(page, "address state:</font></th>"), 150)
+                tmp = Mid(tmp, 9 + InStr(tmp, "size=""2"""), 50)
+                tmp = Trim(Mid(tmp, 1, InStr(tmp, "</font></td>") - 1))
+                pregion = tmp
+            End If
 
             tmp = Mid(page, InStr(page, "IP country:</font></th>"), 300)
             tmp = Mid(tmp, 10 + InStr(tmp, ".png"">"), 75)
@@ -63,7 +56,8 @@ Partial Public Class frmMain
             tmp = Trim(Mid(tmp, 1, InStr(tmp, "(") - 1))
             If pcountry = "" Then pcountry = PrettyCase(tmp)
 
-            tmp = Mid(page, InStr(page, "City: ") + 6)
+            ' The city line ends at its line break; the reply goes on with the address.
+            tmp = Split(Mid(page, InStr(page, "City: ") + 6), vbLf)(0)
             Area = tmp
             If InStr(LCase(Area), "unknown") <> 0 Then Area = ""
             ' The "City, Region" text splits at the comma, and + 2 skips the comma and the space.
@@ -74,30 +68,31 @@ Partial Public Class frmMain
         If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 Then
             tmp = Mid(page, InStr(page, "</td><td nowrap align=center>"))
             Dim m6() As String = Split(tmp, "</td><td nowrap align=center>")
-            ' Cells are read at indexes 2 for country, 4 for region and 5 for city. Fewer than six
-            ' cells raise IndexOutOfRangeException.
-            pregion = StrConv(m6(4), VbStrConv.ProperCase)
-            Area = StrConv(m6(5), VbStrConv.ProperCase)
-            pcountry = StrConv(m6(2), VbStrConv.ProperCase)
+            ' Cells are read at indexes 2 for country, 4 for region and 5 for city. A reply with
+            ' fewer than six cells is passed over.
+            If UBound(m6) >= 5 Then
+                pregion = StrConv(m6(4), VbStrConv.ProperCase)
+                Area = StrConv(m6(5), VbStrConv.ProperCase)
+                pcountry = StrConv(m6(2), VbStrConv.ProperCase)
+            End If
         End If
 
         If pcountry = "" Then page = GetPageHTTP("http://www.dnsstuff.com/tools/ipall.ch?%26ip%3D" & theip)
         If pcountry = "" And Len(page) > 1000 And InStr(page, "Country (per IP registrar):     ") <> 0 Then
             tmp = Mid(page, InStr(page, "Country (per IP registrar):     "), 200)
-            tmp = Trim(Mid(tmp, 30, InStr(tmp, " ") - 1))
-            tmp = Trim(Mid(tmp, 1, InStr(tmp, " ") - 1))
+            ' The value runs to the end of its line; its first word is the country.
+            tmp = Trim(Split(Mid(tmp, 30), vbNewLine)(0))
+            tmp = Trim(Mid(tmp, 1, InStr(tmp & " ", " ") - 1))
 
             pcountry = tmp
             tmp = Mid(page, InStr(page, "City (per outside source):      "), 200)
             tmp = Trim(Mid(tmp, 30, InStr(tmp, "[") - 1))
-            If InStr(tmp, ",") > 0 Then Area = Mid(tmp, 1, InStr(tmp, ",") - 1) : pregion = Mid(tmp, InStr(tmp, ",") + 2) : pregion = Mid(pregion, 1, InStr(pregion, vbNewLine) - 1)
+            If InStr(tmp, ",") > 0 Then Area = Mid(tmp, 1, InStr(tmp, ",") - 1) : pregion = Mid(tmp, InStr(tmp, ",") + 2) : pregion = Mid(pregion, 1, InStr(pregion & vbNewLine, vbNewLine) - 1)
         End If
 
         If pcountry = "" Or Area = "" Then page = GetPageHTTP("http://www.ip2location.com/free.asp?ipaddresses=" & theip)
         If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 Then
             tmp = Mid(page, InStr(page, "<td nowrap align=center>"))
-            Dim m4() As String = Split(tmp, "<td nowrap align=center>")
-            MsgBox(m4(0) & "   " & m4(1) & "   " & m4(2) & "   " & m4(3))
             tmp = Mid(tmp, InStr(tmp, "value=""", ), 200)
             ' value=" is 7 characters, so starting at 8 leaves only the value.
             tmp = Mid(tmp, 8)

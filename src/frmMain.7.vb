@@ -21,6 +21,7 @@ Partial Public Class frmMain
     Private Sub lblSus_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         Dim myProcess As Process
         Dim amFile As String
         Dim mCompany As String
@@ -72,6 +73,7 @@ Partial Public Class frmMain
             If Not myicon.Equals(IntPtr.Zero) Then
                 theicon = Icon.FromHandle(myicon)
                 Me.ImageList1.Images.Add((theicon))
+                DestroyIcon(myicon)
                 ' The image Tag records which lvTemp row the icon belongs to.
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
                 ' lvpath is indexed by image position, so it holds at most 501 paths (indices 0 to
@@ -115,6 +117,7 @@ Partial Public Class frmMain
         Dim Processes() As Process
         Processes = Process.GetProcesses
         For Each PR As Process In Processes
+            mBadProcesses = False
             Try
                 If PR.HasExited = True Then
                     mBadProcesses = True
@@ -124,10 +127,11 @@ Partial Public Class frmMain
             End Try
             If mBadProcesses = False AndAlso PR.HasExited = False Then
                 Try
-                    ' The Try wraps the whole module loop, so one exception (no access to Modules,
-                    ' a missing file, a failed lookup) skips every remaining module of that
-                    ' process.
+                    ' The outer Try skips a process whose Modules can't be read; the inner one
+                    ' passes over a module that fails (a missing file, a failed lookup) and goes
+                    ' on with the process's next module.
                     For Each mModule As ProcessModule In PR.Modules
+                        Try
                         If PR.HasExited = False Then
                             With mModule
                                 Application.DoEvents()
@@ -147,8 +151,8 @@ Partial Public Class frmMain
                                     End If
                                     Dim mTempCompany As String = FileVersionInfo.GetVersionInfo(amFile).FileDescription
                                     ' FileLen returns a Long, and CInt throws OverflowException
-                                    ' for files of 2 GB or more. The outer Catch then abandons the
-                                    ' rest of this process's modules.
+                                    ' for files of 2 GB or more. The inner Catch then passes over
+                                    ' this module.
                                     Dim mFileLen As Integer = CInt(FileLen(amFile))
                                     If mFileLen < 50000 Then
                                         mScore += 3
@@ -162,14 +166,14 @@ Partial Public Class frmMain
                                         If mCompany <> "" Then
                                             ' %22 is an encoded double quote, making the publisher
                                             ' an exact-phrase search term.
-                                            mCompanyQuery = "+%22" + mCompany + "%22"
+                                            mCompanyQuery = "+%22" + Uri.EscapeDataString(mCompany) + "%22"
                                         End If
-                                        Dim strData As String = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + .ModuleName + mCompanyQuery)
+                                        Dim strData As String = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + Uri.EscapeDataString(.ModuleName) + mCompanyQuery)
                                         If InStr(strData, "symantec.com") <> 0 Or InStr(strData, "vil.nai.com") <> 0 Or InStr(strData, "sophos.com") <> 0 Then
                                             ExistsOnGoogle = True
                                             If InStr(strData, "symantec.com") <> 0 And InStr(strData, "vil.nai.com") <> 0 Then
                                                 mScore += 7
-                                            ElseIf InStr(strData, "symantec.com") <> 0 And InStr(strData, "sophos.comm") <> 0 Then
+                                            ElseIf InStr(strData, "symantec.com") <> 0 And InStr(strData, "sophos.com") <> 0 Then
 
 
                                                 mScore += 7
@@ -178,7 +182,7 @@ Partial Public Class frmMain
                                             End If
                                         End If
                                         If mScore < 10 Then
-                                            strData = GetPageHTTP("http://search.yahoo.com/search?p=" + amFile + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                            strData = GetPageHTTP("http://search.yahoo.com/search?p=" + Uri.EscapeDataString(amFile) + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                             If InStr(strData, "symantec.com") <> 0 Or InStr(strData, "vil.nai.com") <> 0 Or InStr(strData, "sophos.com") <> 0 Then
                                                 ytfound = True
                                                 mScore += 7
@@ -221,6 +225,8 @@ Partial Public Class frmMain
                                 End If
                             End With
                         End If
+                        Catch
+                        End Try
                     Next
                 Catch ex As Exception
                 End Try
@@ -238,6 +244,8 @@ Partial Public Class frmMain
     ''' hooking or key-polling text, rated by score and web search hits.
     ''' </summary>
     Private Sub phbKeylogger_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles phbKeylogger.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        phbKeylogger.Enabled = False
         StartSearch()
 
         lblBubble.Text = KeyloggerBubbleText
@@ -246,6 +254,7 @@ Partial Public Class frmMain
 
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         Application.DoEvents()
         Dim myProcess As Process
         Dim mProcList As String
@@ -326,7 +335,7 @@ Partial Public Class frmMain
                         ' Image 2 marks driver rows.
                         Dim item3 As ListViewItem = lvMain.Items.Add(driverName.ToString, 2)
                         item3.SubItems.Add("")
-                        Dim strData As String = GetPageHTTP("http://www.google.com/search?hl=en&q=" + driverName.ToString)
+                        Dim strData As String = GetPageHTTP("http://www.google.com/search?hl=en&q=" + Uri.EscapeDataString(driverName.ToString))
                         ' A Google reply shorter than GoogleFoundThreshhold counts as few hits and
                         ' is rated Very High, the same as a hit on one of the antivirus sites.
                         If Len(strData) < GoogleFoundThreshhold Or InStr(strData, "symantec.com") <> 0 Or InStr(strData, "vil.nai.com") <> 0 Or InStr(strData, "sophos.com") Then
@@ -336,7 +345,7 @@ Partial Public Class frmMain
                             If Len(driverName.ToString) < 5 Then
 
                             Else
-                                strData = GetPageHTTP("http://search.yahoo.com/search?p=%22" + strFileName2 + "%22")
+                                strData = GetPageHTTP("http://search.yahoo.com/search?p=%22" + Uri.EscapeDataString(strFileName2) + "%22")
                                 If Len(strData) > YahooFoundThreshhold Then
                                     If InStr(strData, "symantec.com") <> 0 Or InStr(strData, "vil.nai.com") <> 0 Or InStr(strData, "sophos.com") Then
                                         item3.SubItems.Add("High Risk")
@@ -348,6 +357,9 @@ Partial Public Class frmMain
                                 End If
                             End If
                         End If
+                        ' A driver left unrated gets an empty risk cell, so the path stays in its
+                        ' own column.
+                        If item3.SubItems.Count < 3 Then item3.SubItems.Add("")
                         item3.SubItems.Add(strFileName)
                     End If
                 End If
@@ -380,6 +392,7 @@ Partial Public Class frmMain
                 Dim mIcondraw As Drawing.Bitmap = Icon.FromHandle(myicon).ToBitmap
 
                 Me.ImageList1.Images.Add((mIcondraw))
+                DestroyIcon(myicon)
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
 
                 lvpath(Me.ImageList1.Images.Count - 1) = fullpath
@@ -415,6 +428,7 @@ Partial Public Class frmMain
         Dim Processes() As Process
         Processes = Process.GetProcesses
         For Each PR As Process In Processes
+            mBadProcesses = False
             Try
                 If PR.HasExited = True Then
                     mBadProcesses = True
@@ -425,6 +439,9 @@ Partial Public Class frmMain
             If mBadProcesses = False AndAlso PR.HasExited = False Then
                 Try
                     For Each mModule As ProcessModule In PR.Modules
+                        ' A module that fails (a directory listing or file read) is passed over,
+                        ' and the process's next module starts from no score.
+                        Try
 
                         If PR.HasExited = False Then
                             With mModule
@@ -501,7 +518,7 @@ Partial Public Class frmMain
                                     If Keylogger <> 0 And InStr(tempString, strFileName) = 0 Then
                                         ' Every flagged module costs at least one web request, and
                                         ' DoEvents keeps the form responsive in between.
-                                        Dim mdata As String = GetPageHTTP("http://www.google.com/search?hl=en&q=" + .ModuleName)
+                                        Dim mdata As String = GetPageHTTP("http://www.google.com/search?hl=en&q=" + Uri.EscapeDataString(.ModuleName))
 
                                         ' Module names shorter than 6 characters never count as a
                                         ' Google hit, even when an antivirus site appears.
@@ -518,14 +535,14 @@ Partial Public Class frmMain
                                         ElseIf ExistsOnGoogle = True And amFile <> "Microsoft Corporation" Then
                                             item2.SubItems.Add("High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.Red
-                                        ElseIf mScore >= 6 Or (Len(mdata) < GoogleFoundThreshhold And mScore >= 3) Then
+                                        ElseIf mScore >= 6 Then
                                             item2.SubItems.Add("High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.Red
                                         ElseIf Len(mdata) < GoogleFoundThreshhold And mScore >= 3 Then
                                             item2.SubItems.Add("Medium Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.OrangeRed
                                         ElseIf Len(mdata) > GoogleFoundThreshhold Then
-                                            mdata = GetPageHTTP("http://search.yahoo.com/search?p=" + strFileName + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                            mdata = GetPageHTTP("http://search.yahoo.com/search?p=" + Uri.EscapeDataString(strFileName) + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                             If InStr(mdata, "symantec") <> 0 Then
                                                 ExistsOnGoogle = True
                                                 item2.SubItems.Add("High Risk")
@@ -555,6 +572,11 @@ Partial Public Class frmMain
 
                             End With
                         End If
+                        Catch
+                            Keylogger = 0
+                            mScore = 0
+                            ExistsOnGoogle = False
+                        End Try
                     Next
                 Catch ex As Exception
                 End Try
@@ -562,6 +584,7 @@ Partial Public Class frmMain
         Next
 
         StopSearch("Keylogger Scan Complete.")
+        phbKeylogger.Enabled = True
     End Sub
 
 

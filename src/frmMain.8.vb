@@ -3,6 +3,8 @@ Partial Public Class frmMain
 
 
     Private Sub phbConnections_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles phbConnections.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        phbConnections.Enabled = False
         StartSearch()
         lblBubble.Text = ConnectionsBubbleText
         Application.DoEvents()
@@ -15,6 +17,7 @@ Partial Public Class frmMain
         Dim lsttemp(500) As String
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         Application.DoEvents()
 
         With lvMain
@@ -54,6 +57,7 @@ Partial Public Class frmMain
             If myicon <> 0 Then
                 Dim bmpIcon As Bitmap = Icon.FromHandle(myicon).ToBitmap
                 ImageList1.Images.Add(bmpIcon)
+                DestroyIcon(myicon)
                 ImageList1.Images.Item(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
                 lsttemp(ImageList1.Images.Count - 1) = programpath
 
@@ -111,7 +115,7 @@ Partial Public Class frmMain
 
                 Next
                 ' got our processline so dealing with it here
-                If CatchNext And lstReturned(0) <> "" And InStr(strConnections, lstReturned(2)) = 0 Then
+                If CatchNext And lstReturned(0) <> "" And InStr("," & strConnections, "," & lstReturned(2) & ",") = 0 Then
                     lstReturned(4) = Mid(lstReturned(4), 1, Len(lstReturned(4)) - 1)
                     For a = 0 To lvTemp.Items.Count - 1
                         Dim newprogramloc As String
@@ -135,7 +139,8 @@ Partial Public Class frmMain
                             objListItem = lvMain.Items.Add(strprocname, findexenames(newprogramloc, lsttemp))
                             lvMain.Items.Item(lvMain.Items.Count - 1).Tag = lvTemp.Items.Item(a).SubItems(0).Text
 
-                            Dim strPort() = Split(lstReturned(2), ":")
+                            ' The port follows the last colon; an IPv6 address such as "[::1]" loses its brackets.
+                            Dim strPort() = {Mid(lstReturned(2), 1, InStrRev(lstReturned(2), ":") - 1).Trim("["c, "]"c), Mid(lstReturned(2), InStrRev(lstReturned(2), ":") + 1)}
                             strConnections = strConnections & lstReturned(2) & ","
                             objListItem.SubItems.Add(strPort(0))
                             objListItem.SubItems.Add(strPort(1))
@@ -152,16 +157,20 @@ Partial Public Class frmMain
             End If
         Next
         StopSearch("Connect Scan Complete.")
+        phbConnections.Enabled = True
     End Sub
 
 
 
     Private Sub phbPorts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles phbPorts.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        phbPorts.Enabled = False
         StartSearch()
         lblBubble.Text = PortsBubbleText
         Application.DoEvents()
 
         lvTemp.Items.Clear()
+        ClearProgramIcons()
 
         Application.DoEvents()
 
@@ -236,6 +245,7 @@ Partial Public Class frmMain
             If myicon <> 0 Then
                 Dim bmpIcon As Bitmap = Icon.FromHandle(myicon).ToBitmap
                 ImageList1.Images.Add(bmpIcon)
+                DestroyIcon(myicon)
                 ImageList1.Images.Item(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
                 lsttemp(ImageList1.Images.Count - 1) = programpath
 
@@ -281,6 +291,8 @@ Partial Public Class frmMain
                 Replace(arrLine(a), "   ", "  ")
                 pEntry = Split(arrLine(a), "  ")
                 Dim counter As Integer = 0
+                ' A UDP line has no state, so its fifth field must not keep the line before's PID.
+                Array.Clear(strPID, 0, strPID.Length)
                 For j = 0 To UBound(pEntry)
                     pEntry(j) = Trim(pEntry(j))
                     Replace(pEntry(j), vbLf, "")
@@ -295,7 +307,7 @@ Partial Public Class frmMain
                     End If
                 Next
                 ' got our processline so dealing with it here
-                If CatchNext And strPID(0) <> "" And InStr(strConnection, strPID(2)) = 0 Then
+                If CatchNext And strPID(0) <> "" And InStr("," & strConnection, "," & strPID(1) & ",") = 0 Then
 
 
                     If strPID(4) = "" Then strPID(4) = strPID(3)
@@ -316,7 +328,7 @@ Partial Public Class frmMain
                         Dim newprogramloc As String
                         newprogramloc = lvTemp.Items.Item(i).SubItems(2).Text
 
-                        If strPID(4) = lvTemp.Items.Item(i).Text And InStr(serviceconnections, strPort(1) & ";") = 0 Then
+                        If strPID(4) = lvTemp.Items.Item(i).Text And InStr(";" & serviceconnections, ";" & strPort(1) & ";") = 0 Then
                             serviceconnections = serviceconnections & strPort(1) & ";"
                             objListItem = lvMain.Items.Add(strPort(1), findexenames(newprogramloc, lsttemp))
                             lvMain.Items.Item(lvMain.Items.Count - 1).Tag = strPID(4)
@@ -378,6 +390,7 @@ Partial Public Class frmMain
             End If
         Next
         StopSearch("Port Scan Complete.")
+        phbPorts.Enabled = True
     End Sub
 
 End Class

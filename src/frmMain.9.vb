@@ -34,6 +34,8 @@ Partial Public Class frmMain
 #Region "Clicks"
 
     Private Sub phbPrograms_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbPrograms.Click
+        ' Off while the scan runs, since its DoEvents would let a second click start it again inside.
+        phbPrograms.Enabled = False
         StartSearch()
         lblBubble.Text = ProgramsBubbleText
         Application.DoEvents()
@@ -42,6 +44,7 @@ Partial Public Class frmMain
         Dim start As Integer
         lvMain.Items.Clear()
         lvTemp.Items.Clear()
+        ClearProgramIcons()
         Application.DoEvents()
 
         Dim peTopItem As ListViewItem
@@ -99,6 +102,7 @@ Partial Public Class frmMain
                 Dim mybit As Bitmap
                 mybit = Icon.FromHandle(myicon).ToBitmap
                 ImageList1.Images.Add(mybit)
+                DestroyIcon(myicon)
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
                 ' temp holds each path at the same index as its image in ImageList1, and is later
                 ' passed to findexenames together with a path.
@@ -184,9 +188,11 @@ Partial Public Class frmMain
                     Dim Row As ListViewItem
 
                     ' Reading Modules can throw for protected processes. The rest of that process
-                    ' is then dropped, but rows already added for it stay.
+                    ' is then dropped, but rows already added for it stay. A module that can't be
+                    ' read is passed over alone.
                     Try
                         For Each mod1 As ProcessModule In prc.Modules
+                            Try
 
                             If prc.HasExited = False Then
                                 With mod1
@@ -240,17 +246,17 @@ Partial Public Class frmMain
                                         ' listed once, even when several processes load it.
                                         If InStr(paths, pathtemp) = 0 And pathtemp2 <> "Hide-My-IP.com" Then
 
-                                            Dim findextension As String
+                                            Dim findextension As String = ""
                                             Dim findstring As String
                                             Dim temptemp As String
 
                                             ' %22 is a URL-encoded double quote, so the publisher
                                             ' is searched as an exact phrase.
                                             If pathtemp2 <> "" Then
-                                                findextension = "+%22" + pathtemp2 + "%22"
+                                                findextension = "+%22" + Uri.EscapeDataString(pathtemp2) + "%22"
                                             End If
                                             temptemp = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + _
-                                                                        mod1.ModuleName + findextension)
+                                                                        Uri.EscapeDataString(mod1.ModuleName) + findextension)
 
 
                                             If InStr(temptemp, "symantec.com") <> 0 Or _
@@ -281,7 +287,7 @@ Partial Public Class frmMain
                                             ' module name.
                                             If risk < 10 Then
                                                 temptemp = GetPageHTTP("http://search.yahoo.com/search?" +
-                                                                       "p=" + pathtemp + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                                                       "p=" + Uri.EscapeDataString(pathtemp) + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
 
 
                                                 If InStr(temptemp, "symantec.com") <> 0 Or _
@@ -332,6 +338,8 @@ Partial Public Class frmMain
                                     End If
                                 End With
                             End If
+                            Catch
+                            End Try
                         Next
                     Catch ex As Exception
                     End Try
@@ -339,6 +347,7 @@ Partial Public Class frmMain
             End If
         Next
         StopSearch("Suspicious Program Scan Complete.")
+        phbPrograms.Enabled = True
     End Sub
 
     Private Sub phbFileInfo_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbFileInfo.Click
@@ -528,6 +537,7 @@ Partial Public Class frmMain
         objSave.InitialDirectory = Application.StartupPath
         objSave.Filter = "Text Files (*.txt)|*.txt|All files (*.*)|*.*"
         Dim result As DialogResult = objSave.ShowDialog()
+        If result <> DialogResult.OK Then Exit Sub
 
         For i = 0 To lvMain.Columns.Count - 1
             f2temp = f2temp + lvMain.Columns(i).Text + ControlChars.Tab
@@ -543,13 +553,13 @@ Partial Public Class frmMain
         Next
 
         Try
-            ' AppendText adds to an existing file instead of replacing it. Write errors are
-            ' swallowed without a message.
-            Dim file As StreamWriter = System.IO.File.AppendText(objSave.FileName)
+            ' CreateText replaces a file that the user chose to overwrite.
+            Dim file As StreamWriter = System.IO.File.CreateText(objSave.FileName)
             file.Write(f2temp)
             file.Flush()
             file.Close()
         Catch ex As Exception
+            MsgBox("The items could not be saved." & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "Items Not Saved")
         End Try
         Exit Sub
     End Sub

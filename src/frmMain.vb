@@ -25,6 +25,7 @@ Partial Public Class frmMain
         ' DoubleBuffer only takes full effect together with UserPaint and AllPaintingInWmPaint, so
         ' these three flags must stay set as a group to avoid flicker.
         Me.SetStyle(Windows.Forms.ControlStyles.UserPaint, True)
+        designerImages = ImageList1.Images.Count
 
 
         Me.Visible = False
@@ -102,6 +103,8 @@ Partial Public Class frmMain
     Private i As Integer
 
     Private myicon As IntPtr
+    ' How many images the designer put in ImageList1; the scans add program icons after them.
+    Private designerImages As Integer
     Private theicon As System.Drawing.Icon
 
     ''' <summary>

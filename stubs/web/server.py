@@ -14,15 +14,15 @@ DATA = os.path.dirname(os.path.abspath(__file__))
 
 
 def location(ip):
-    """hostip's text for an address in iplocations.txt, or None."""
+    """hostip's text for an address in iplocations.txt (IPv4 ranges), or None."""
     try:
         address = ipaddress.ip_address(ip)
     except ValueError:
         return None
     for line in open(os.path.join(DATA, 'iplocations.txt'), encoding='utf-8'):
         first, last, code, country, city = line.rstrip('\n').split('\t')
-        if ipaddress.ip_address(first) <= address <= ipaddress.ip_address(last):
-            return 'Country: %s (%s)\nCity: %s' % (country, code, city)
+        if address.version == 4 and ipaddress.ip_address(first) <= address <= ipaddress.ip_address(last):
+            return 'Country: %s (%s)\nCity: %s\n\nIP: %s\n' % (country, code, city, ip)
     return None
 
 
