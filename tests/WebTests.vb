@@ -16,6 +16,8 @@ Public Class WebTests
         Assert.Equal("Mountain View, CA, United States", main.GetIPLocation("8.8.8.8"))
         Assert.Equal("Mountain View, CA, United States", myAppSettings.getValue("8.8.8.8"))
         Assert.Equal("Unknown Location", main.GetIPLocation("192.0.2.1"))
+        ' The second call is answered from the cache.
+        Assert.Equal("Unknown Location", main.GetIPLocation("192.0.2.1"))
     End Sub
 
     <Fact>
