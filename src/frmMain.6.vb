@@ -65,7 +65,7 @@ Partial Public Class frmMain
         End If
 
         If pcountry = "" Or Area = "" Then page = GetPageHTTP("http://www.ip2location.com/free.asp?ipaddresses=" & theip)
-        If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 Then
+        If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 And InStr(page, "</td><td nowrap align=center>") <> 0 Then
             tmp = Mid(page, InStr(page, "</td><td nowrap align=center>"))
             Dim m6() As String = Split(tmp, "</td><td nowrap align=center>")
             ' Cells are read at indexes 2 for country, 4 for region and 5 for city. A reply with
@@ -91,7 +91,7 @@ Partial Public Class frmMain
         End If
 
         If pcountry = "" Or Area = "" Then page = GetPageHTTP("http://www.ip2location.com/free.asp?ipaddresses=" & theip)
-        If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 Then
+        If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 And InStr(page, "value=""") <> 0 Then
             tmp = Mid(page, InStr(page, "<td nowrap align=center>"))
             tmp = Mid(tmp, InStr(tmp, "value=""", ), 200)
             ' value=" is 7 characters, so starting at 8 leaves only the value.
