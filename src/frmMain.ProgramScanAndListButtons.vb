@@ -246,17 +246,17 @@ Partial Public Class frmMain
                                         ' listed once, even when several processes load it.
                                         If InStr(paths, pathtemp) = 0 And pathtemp2 <> "Hide-My-IP.com" Then
 
-                                            Dim findextension As String = ""
+                                            Dim companyQuery As String = ""
                                             Dim findstring As String
                                             Dim temptemp As String
 
                                             ' %22 is a URL-encoded double quote, so the publisher
                                             ' is searched as an exact phrase.
                                             If pathtemp2 <> "" Then
-                                                findextension = "+%22" + Uri.EscapeDataString(pathtemp2) + "%22"
+                                                companyQuery = "+%22" + Uri.EscapeDataString(pathtemp2) + "%22"
                                             End If
                                             temptemp = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + _
-                                                                        Uri.EscapeDataString(mod1.ModuleName) + findextension)
+                                                                        Uri.EscapeDataString(mod1.ModuleName) + companyQuery)
 
 
                                             If InStr(temptemp, "symantec.com") <> 0 Or _

@@ -259,14 +259,14 @@ Partial Public Class frmMain
 
                                     If InStr(allfiles, thepath) = 0 Then 'checks for duplication
 
-                                        Dim ekrankoeff As String = ""
+                                        Dim companyQuery As String = ""
                                         ' %22 is an encoded double quote, so the publisher is
                                         ' searched as a phrase. With no publisher, nothing is
                                         ' appended.
-                                        If thecompanyname <> "" Then ekrankoeff = "+%22" & Uri.EscapeDataString(thecompanyname) & "%22"
+                                        If thecompanyname <> "" Then companyQuery = "+%22" & Uri.EscapeDataString(thecompanyname) & "%22"
 
                                         Dim oldtext As String
-                                        oldtext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & Uri.EscapeDataString(.ModuleName) & ekrankoeff)
+                                        oldtext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & Uri.EscapeDataString(.ModuleName) & companyQuery)
                                         If InStr(oldtext, "symantec.com") <> 0 Or InStr(oldtext, "vil.nai.com") <> 0 Or InStr(oldtext, "sophos.com") <> 0 Then
                                             bgoogled = True
 
