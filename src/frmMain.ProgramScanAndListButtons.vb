@@ -23,7 +23,7 @@ Partial Public Class frmMain
             ' INVOKEIDLIST mask is what lets the "properties" verb open the dialog.
             SEI.cbSize = System.Runtime.InteropServices.Marshal.SizeOf(GetType(SHELLEXECUTEINFO))
             SEI.lpFile = Path
-            SEI.nShow = 5
+            SEI.nShow = SW_SHOW
             SEI.fMask = SEE_MASK_INVOKEIDLIST
             SEI.lpVerb = "properties"
             ShellExecuteEX(SEI)
