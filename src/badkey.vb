@@ -11,11 +11,11 @@ Public Class badkey
         Me.SetStyle(ControlStyles.UserPaint, True)
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdChange.Click
+    Private Sub cmdChange_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdChange.Click
         AppContext.SwitchTo(New key(), False)
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdReact.Click
+    Private Sub cmdReact_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdReact.Click
         ' The designer sets TopMost, so it is cleared first to keep the browser from opening
         ' behind this dialog.
         TopMost = False

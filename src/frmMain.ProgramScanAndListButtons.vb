@@ -350,7 +350,7 @@ Partial Public Class frmMain
         phbPrograms.Enabled = True
     End Sub
 
-    Private Sub phbFileInfo_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbFileInfo.Click
+    Private Sub phbFileInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbFileInfo.Click
         Dim total As Integer
         total = 0
         Dim Item As ListViewItem
@@ -476,7 +476,7 @@ Partial Public Class frmMain
         Exit Sub
     End Sub
 
-    Private Sub phbClose_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbClose.Click
+    Private Sub phbClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbClose.Click
         Dim total As Integer
         Dim removedone As Boolean
         removedone = False
@@ -514,7 +514,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub phbSave_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbSave.Click
+    Private Sub phbSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles phbSave.Click
         Dim total As Integer
         total = 0
         Dim i As Integer

@@ -46,7 +46,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Hidden rather than closed, so the main form stays alive while About is shown.
     ''' </summary>
-    Private Sub lblAbout_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkAbout.LinkClicked
+    Private Sub lnkAbout_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkAbout.LinkClicked
         Dim myFrmAbout As New frmAbout()
         Me.Hide()
         myFrmAbout.Show()
