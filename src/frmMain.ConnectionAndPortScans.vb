@@ -12,7 +12,7 @@ Partial Public Class frmMain
         Dim i, a, p As Integer
         Dim programpath, programname As String
         Dim strConnections As String
-        Dim pCurrentProcessName, strlocation As String
+        Dim pCurrentProcessName, strPublisher As String
         Dim objListItem As ListViewItem
         Dim lsttemp(500) As String
         lvMain.Items.Clear()
@@ -66,8 +66,8 @@ Partial Public Class frmMain
             Else
                 objListItem = lvTemp.Items.Add(ProgCur.Id)
                 If (programpath <> "") And System.IO.File.Exists(programpath) Then
-                    strlocation = System.Diagnostics.FileVersionInfo.GetVersionInfo(programpath).CompanyName
-                    If InStr(strlocation, "Microsoft") <> 0 Or ProgCur.Id = 4 Or ProgCur.Id = 0 Then
+                    strPublisher = System.Diagnostics.FileVersionInfo.GetVersionInfo(programpath).CompanyName
+                    If InStr(strPublisher, "Microsoft") <> 0 Or ProgCur.Id = 4 Or ProgCur.Id = 0 Then
                         lvTemp.Items.Item(lvTemp.Items.Count - 1).ImageIndex = 0
                     End If
                 Else
@@ -217,7 +217,7 @@ Partial Public Class frmMain
         Dim badportarray() = Split(badportlisttemp, "||")
 
         Dim lsttemp(500) As String
-        Dim pCurrentPort As String
+        Dim pCurrentProcessName As String
         Dim programpath As String
         Dim programname As String
         Dim objListItem As ListViewItem
@@ -225,20 +225,20 @@ Partial Public Class frmMain
             Try ' Get info for current process
                 programpath = ""
                 programname = ""
-                pCurrentPort = ""
+                pCurrentProcessName = ""
                 If ProgCur.ProcessName = "System" Or ProgCur.Id = 4 Then
                     programpath = "System"
-                    pCurrentPort = "System"
+                    pCurrentProcessName = "System"
                 End If
                 If ProgCur.ProcessName = "Idle" Or ProgCur.Id = 0 Then
                     programpath = "Idle"
-                    pCurrentPort = "Idle"
+                    pCurrentProcessName = "Idle"
                 End If
 
                 programpath = ProgCur.MainModule.FileName
                 programpath = Replace(programpath, "\??\", "")
                 programname = ProgCur.MainWindowTitle
-                pCurrentPort = ProgCur.MainModule.ModuleName
+                pCurrentProcessName = ProgCur.MainModule.ModuleName
             Catch
             End Try
             myicon = ExtractIcon(IntPtr.Zero, programpath, 0)
@@ -266,22 +266,22 @@ Partial Public Class frmMain
             End If
 
             objListItem.SubItems.Add(ProgCur.Id)
-            Dim strExec As String = System.IO.Path.GetFileNameWithoutExtension(pCurrentPort)
+            Dim strExec As String = System.IO.Path.GetFileNameWithoutExtension(pCurrentProcessName)
             Try
                 If strExec = "" Then strExec = ProgCur.ProcessName
             Catch
             End Try
             objListItem.SubItems.Add(programpath) ' have to kept this as it is used to get the index number incase the process is closed
-            objListItem.SubItems.Add(pCurrentPort)
+            objListItem.SubItems.Add(pCurrentProcessName)
         Next
 
         Dim tempres = RunDosCommand("netstat -ano", 50)
         Dim pEntry() As String
         Dim i, a As Integer
-        Dim strPID(4) As String
+        Dim lstReturned(4) As String
         Dim CatchNext As Boolean
         CatchNext = 0
-        Dim strCompany, strConnection, strprocname, strprogname, strbadport As String
+        Dim strCompany, strConnection, strDescription, strprocname, strbadport As String
         Dim arrLine() = Split(tempres, vbLf)
         Dim serviceconnections As String
         For a = 3 To UBound(arrLine)
@@ -292,14 +292,14 @@ Partial Public Class frmMain
                 pEntry = Split(arrLine(a), "  ")
                 Dim counter As Integer = 0
                 ' A UDP line has no state, so its fifth field must not keep the line before's PID.
-                Array.Clear(strPID, 0, strPID.Length)
+                Array.Clear(lstReturned, 0, lstReturned.Length)
                 For j = 0 To UBound(pEntry)
                     pEntry(j) = Trim(pEntry(j))
                     Replace(pEntry(j), vbLf, "")
                     Replace(pEntry(j), vbCr, "")
 
                     If CatchNext And pEntry(j) <> "" Then
-                        strPID(counter) = pEntry(j)
+                        lstReturned(counter) = pEntry(j)
                         counter += 1
                     End If
                     If pEntry(j).StartsWith("PID") Then
@@ -307,31 +307,31 @@ Partial Public Class frmMain
                     End If
                 Next
                 ' got our processline so dealing with it here
-                If CatchNext And strPID(0) <> "" And InStr("," & strConnection, "," & strPID(1) & ",") = 0 Then
+                If CatchNext And lstReturned(0) <> "" And InStr("," & strConnection, "," & lstReturned(1) & ",") = 0 Then
 
 
-                    If strPID(4) = "" Then strPID(4) = strPID(3)
+                    If lstReturned(4) = "" Then lstReturned(4) = lstReturned(3)
 
 
-                    strPID(4) = Mid(strPID(4), 1, Len(strPID(4)) - 1)
+                    lstReturned(4) = Mid(lstReturned(4), 1, Len(lstReturned(4)) - 1)
 
                     For i = 0 To lvTemp.Items.Count - 1
-                        If InStr(strPID(1), "]") <> 0 Then
-                            strPID(1) = "123.123.123.123:" & Mid(strPID(1), InStrRev(strPID(1), "]") + 2)
+                        If InStr(lstReturned(1), "]") <> 0 Then
+                            lstReturned(1) = "123.123.123.123:" & Mid(lstReturned(1), InStrRev(lstReturned(1), "]") + 2)
 
                         End If
 
-                        Dim strPort() = Split(strPID(1), ":")
+                        Dim strPort() = Split(lstReturned(1), ":")
 
-                        strConnection = strConnection & strPID(1) & ","
+                        strConnection = strConnection & lstReturned(1) & ","
 
                         Dim newprogramloc As String
                         newprogramloc = lvTemp.Items.Item(i).SubItems(2).Text
 
-                        If strPID(4) = lvTemp.Items.Item(i).Text And InStr(";" & serviceconnections, ";" & strPort(1) & ";") = 0 Then
+                        If lstReturned(4) = lvTemp.Items.Item(i).Text And InStr(";" & serviceconnections, ";" & strPort(1) & ";") = 0 Then
                             serviceconnections = serviceconnections & strPort(1) & ";"
                             objListItem = lvMain.Items.Add(strPort(1), findexenames(newprogramloc, lsttemp))
-                            lvMain.Items.Item(lvMain.Items.Count - 1).Tag = strPID(4)
+                            lvMain.Items.Item(lvMain.Items.Count - 1).Tag = lstReturned(4)
 
                             If findportinarray(strPort(1), portarray) <> "" Then
                                 objListItem.SubItems.Add(findportinarray(strPort(1), portarray))
@@ -342,11 +342,11 @@ Partial Public Class frmMain
 
                             If System.IO.File.Exists(newprogramloc) Then
                                 strCompany = System.Diagnostics.FileVersionInfo.GetVersionInfo(newprogramloc).CompanyName
-                                strprocname = System.Diagnostics.FileVersionInfo.GetVersionInfo(newprogramloc).FileDescription
-                                If strprocname <> "" Then
-                                    strprogname = strprocname & " (" & Mid(newprogramloc, InStrRev(newprogramloc, "\") + 1) & ")"
+                                strDescription = System.Diagnostics.FileVersionInfo.GetVersionInfo(newprogramloc).FileDescription
+                                If strDescription <> "" Then
+                                    strprocname = strDescription & " (" & Mid(newprogramloc, InStrRev(newprogramloc, "\") + 1) & ")"
                                 Else
-                                    strprogname = Mid(newprogramloc, InStrRev(newprogramloc, "\") + 1)
+                                    strprocname = Mid(newprogramloc, InStrRev(newprogramloc, "\") + 1)
                                 End If
                             End If
 
