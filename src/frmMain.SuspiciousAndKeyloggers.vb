@@ -26,7 +26,7 @@ Partial Public Class frmMain
         Dim amFile As String
         Dim mCompany As String
         Dim mCompanyQuery As String
-        Dim tempPath As String
+        Dim mWindowTitle As String
         '======= List Icon Stuff ============
         Dim fullpath As String
         Dim item As ListViewItem
@@ -42,30 +42,30 @@ Partial Public Class frmMain
         End With
         Dim lvpath(500) As String
 
-        Dim listp As String
+        Dim mModuleName As String
         For Each myProcess In Process.GetProcesses
             Try
                 fullpath = ""
-                tempPath = ""
-                listp = ""
+                mWindowTitle = ""
+                mModuleName = ""
                 ' If MainModule throws below (access denied, or the System and Idle
-                ' pseudo-processes), the Catch keeps whatever fullpath and listp hold. That is
+                ' pseudo-processes), the Catch keeps whatever fullpath and mModuleName hold. That is
                 ' "System" or "Idle" here and "" for any other process.
                 If myProcess.ProcessName = "System" Or myProcess.Id = 4 Then
                     fullpath = "System"
-                    listp = "System"
+                    mModuleName = "System"
                 End If
 
 
                 If myProcess.ProcessName = "Idle" Or myProcess.Id = 0 Then
                     fullpath = "Idle"
-                    listp = "Idle"
+                    mModuleName = "Idle"
                 End If
                 fullpath = myProcess.MainModule.FileName
                 ' Removes the NT "\??\" prefix so File.Exists and the icon lookup accept the path.
                 fullpath = Replace(fullpath, "\??\", "")
-                tempPath = myProcess.MainWindowTitle
-                listp = myProcess.MainModule.ModuleName
+                mWindowTitle = myProcess.MainWindowTitle
+                mModuleName = myProcess.MainModule.ModuleName
             Catch
             End Try
 
@@ -99,12 +99,12 @@ Partial Public Class frmMain
                 End If
             End If
             item.SubItems.Add(CStr(myProcess.Id))
-            Dim filen As String = System.IO.Path.GetFileNameWithoutExtension(listp)
+            Dim filen As String = System.IO.Path.GetFileNameWithoutExtension(mModuleName)
             If filen = "" Then
                 filen = myProcess.ProcessName
             End If
             item.SubItems.Add(fullpath)
-            item.SubItems.Add(listp)
+            item.SubItems.Add(mModuleName)
         Next
         ' A ";"-separated list of paths already listed, so a module loaded by several processes is
         ' rated and searched only once per scan.
@@ -149,7 +149,7 @@ Partial Public Class frmMain
                                     If Not FileVersionInfo.GetVersionInfo(amFile).ProductVersion = "" Or Not FileVersionInfo.GetVersionInfo(amFile).Comments = "" Or Not FileVersionInfo.GetVersionInfo(amFile).FileDescription = "" Then
                                         mScore += 1
                                     End If
-                                    Dim mTempCompany As String = FileVersionInfo.GetVersionInfo(amFile).FileDescription
+                                    Dim mDescription As String = FileVersionInfo.GetVersionInfo(amFile).FileDescription
                                     ' FileLen returns a Long, and CInt throws OverflowException
                                     ' for files of 2 GB or more. The inner Catch then passes over
                                     ' this module.
@@ -257,10 +257,10 @@ Partial Public Class frmMain
         ClearProgramIcons()
         Application.DoEvents()
         Dim myProcess As Process
-        Dim mProcList As String
-        Dim strBad As String
-        Dim amFile As String
-        Dim tempPath As String
+        Dim mModuleName As String
+        Dim mDescription As String
+        Dim mCompany As String
+        Dim mWindowTitle As String
         '======= List Icon Stuff ============
         Dim fullpath As String
         Dim item As ListViewItem
@@ -285,33 +285,32 @@ Partial Public Class frmMain
         Dim mBadProcesses As Boolean = False
         Dim ExistsOnGoogle As Boolean = False
         Dim mScore As Integer = 0
-        ' This holds the system directory, not a file path.
-        Dim strkernel32 As String = System.Environment.SystemDirectory
-        Dim tempPath2 As String = System.Environment.GetEnvironmentVariable("WINDIR")
+        Dim strSystemDir As String = System.Environment.SystemDirectory
+        Dim strWinDir As String = System.Environment.GetEnvironmentVariable("WINDIR")
         ' The trailing backslash keeps the separator when the NT prefix is swapped. Example:
         ' "\SystemRoot\system32\drivers\x.sys" becomes "C:\Windows\system32\drivers\x.sys" when
         ' WINDIR is "C:\Windows".
-        tempPath2 = tempPath2 & "\"
+        strWinDir = strWinDir & "\"
         Dim strFileName As String
         Dim strFileName2 As String
-        If GetKernelModeProcesses.GetKernelmodeProcesses = True Then
+        If GetKernelModeProcesses.GetKernelModeProcesses = True Then
             Dim numberDrivers As Integer = GetKernelModeProcesses.GetNumDrives()
             Dim bufferSize As Integer = 1024
             For i = 0 To numberDrivers - 1
                 Dim pBase As New IntPtr
-                Dim fileName As New StringBuilder(bufferSize)
+                Dim driverId As New StringBuilder(bufferSize)
                 Dim driverName As New StringBuilder(bufferSize)
-                Dim baseString As New StringBuilder(bufferSize)
-                If GetKernelModeProcesses.GetDriverInfo(i, pBase, fileName, driverName, baseString) = True Then
-                    strFileName = baseString.ToString()
+                Dim fileName As New StringBuilder(bufferSize)
+                If GetKernelModeProcesses.GetDriverInfo(i, pBase, driverId, driverName, fileName) = True Then
+                    strFileName = fileName.ToString()
                     ' Matching is case-sensitive, so only these two spellings are rewritten.
                     ' Others fall through to the drive-letter check below.
                     If strFileName.StartsWith("\Windows\") Or strFileName.StartsWith("\WINDOWS\") Then
-                        strFileName = Replace(strFileName, "\Windows\", tempPath2)
-                        strFileName = Replace(strFileName, "\WINDOWS\", tempPath2)
+                        strFileName = Replace(strFileName, "\Windows\", strWinDir)
+                        strFileName = Replace(strFileName, "\WINDOWS\", strWinDir)
                     ElseIf strFileName.StartsWith("\SystemRoot\") Or strFileName.StartsWith("\SYSTEMROOT\") Then
-                        strFileName = Replace(strFileName, "\SystemRoot\", tempPath2)
-                        strFileName = Replace(strFileName, "\SYSTEMROOT\", tempPath2)
+                        strFileName = Replace(strFileName, "\SystemRoot\", strWinDir)
+                        strFileName = Replace(strFileName, "\SYSTEMROOT\", strWinDir)
                     End If
                     ' The "\??\" prefix is stripped before the ":" test, so a path like
                     ' "\??\C:\x.sys" counts as rooted.
@@ -327,7 +326,7 @@ Partial Public Class frmMain
                     ' A name with no drive colon is taken to be a bare file in the system driver
                     ' folder. Example: "x.sys" becomes "C:\Windows\system32\drivers\x.sys".
                     If InStr(strFileName, ":") = 0 Then
-                        strFileName = strkernel32 & "\drivers\" & strFileName
+                        strFileName = strSystemDir & "\drivers\" & strFileName
                     End If
                     ' Only drivers whose file cannot be found on disk are listed. Names starting
                     ' with lowercase "dump" are excluded.
@@ -368,21 +367,21 @@ Partial Public Class frmMain
         For Each myProcess In Process.GetProcesses
             Try
                 fullpath = ""
-                tempPath = ""
-                mProcList = ""
+                mWindowTitle = ""
+                mModuleName = ""
                 If myProcess.ProcessName = "System" Or myProcess.Id = 4 Then
                     fullpath = "System"
-                    mProcList = "System"
+                    mModuleName = "System"
                 End If
                 If myProcess.ProcessName = "Idle" Or myProcess.Id = 0 Then
                     fullpath = "Idle"
-                    mProcList = "Idle"
+                    mModuleName = "Idle"
                 End If
                 fullpath = myProcess.MainModule.FileName
 
                 fullpath = Replace(fullpath, "\??\", "")
-                tempPath = myProcess.MainWindowTitle
-                mProcList = myProcess.MainModule.ModuleName
+                mWindowTitle = myProcess.MainWindowTitle
+                mModuleName = myProcess.MainModule.ModuleName
             Catch
 
             End Try
@@ -413,7 +412,7 @@ Partial Public Class frmMain
                 End If
             End If
             item.SubItems.Add(CStr(myProcess.Id))
-            Dim filen As String = System.IO.Path.GetFileNameWithoutExtension(mProcList)
+            Dim filen As String = System.IO.Path.GetFileNameWithoutExtension(mModuleName)
             If filen = "" Then
                 Try
                     filen = myProcess.ProcessName
@@ -422,7 +421,7 @@ Partial Public Class frmMain
             End If
 
             item.SubItems.Add(fullpath)
-            item.SubItems.Add(mProcList)
+            item.SubItems.Add(mModuleName)
         Next
 
         Dim Processes() As Process
@@ -446,15 +445,15 @@ Partial Public Class frmMain
                         If PR.HasExited = False Then
                             With mModule
                                 strFileName = Replace(.FileName, "\??\", "")
-                                amFile = Trim(FileVersionInfo.GetVersionInfo(strFileName).CompanyName)
-                                strBad = FileVersionInfo.GetVersionInfo(strFileName).FileDescription
+                                mCompany = Trim(FileVersionInfo.GetVersionInfo(strFileName).CompanyName)
+                                mDescription = FileVersionInfo.GetVersionInfo(strFileName).FileDescription
                                 Dim mFileLen As Integer = CInt(FileLen(strFileName))
 
 
                                 ' A module is rated only if it is not yet listed, is under
                                 ' 2,500,000 bytes, and neither its publisher nor its module name
                                 ' contains one of these exclusions. All tests are case-sensitive.
-                                If InStr(tempString, strFileName) = 0 And mFileLen < 2500000 And InStr(amFile, "Microsoft") = 0 And InStr(amFile, "My Privacy Tools") = 0 And InStr(amFile, "Hide-My-IP.com") = 0 And InStr(.ModuleName, "SOUNDMAN") = 0 Then
+                                If InStr(tempString, strFileName) = 0 And mFileLen < 2500000 And InStr(mCompany, "Microsoft") = 0 And InStr(mCompany, "My Privacy Tools") = 0 And InStr(mCompany, "Hide-My-IP.com") = 0 And InStr(.ModuleName, "SOUNDMAN") = 0 Then
 
                                     If (InStr(LCase(strFileName), ".dll")) Then
                                         ' A DLL is flagged when it has both CallNextHookEx and
@@ -489,7 +488,7 @@ Partial Public Class frmMain
                                                 mScore += 3
                                             End If
                                             ' Catches an empty or one-character publisher.
-                                            If Len(amFile) < 2 Then
+                                            If Len(mCompany) < 2 Then
                                                 mScore += 3
                                             End If
                                             ' Mid up to InStrRev keeps the trailing backslash,
@@ -498,7 +497,7 @@ Partial Public Class frmMain
                                             ' Here SEE_MASK_INVOKEIDLIST (12) serves as a
                                             ' file-count limit. A module in a folder under WINDIR
                                             ' holding fewer than 12 files scores 2 more.
-                                            If newDir.GetFiles("*.*").GetLength(0) < SEE_MASK_INVOKEIDLIST And InStr(LCase(strFileName), LCase(tempPath2)) <> 0 Then
+                                            If newDir.GetFiles("*.*").GetLength(0) < SEE_MASK_INVOKEIDLIST And InStr(LCase(strFileName), LCase(strWinDir)) <> 0 Then
                                                 mScore += 2
                                             End If
                                         End If
@@ -528,11 +527,11 @@ Partial Public Class frmMain
                                         Dim item2 As ListViewItem = lvMain.Items.Add(.ModuleName, findexenames(strFileName, lvpath))
                                         ' The row keeps the owning process id for later lookup.
                                         lvMain.Items(lvMain.Items.Count - 1).Tag = PR.Id
-                                        item2.SubItems.Add(amFile)
+                                        item2.SubItems.Add(mCompany)
                                         If mScore >= 8 And ExistsOnGoogle = True Then
                                             item2.SubItems.Add("Very High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.Red
-                                        ElseIf ExistsOnGoogle = True And amFile <> "Microsoft Corporation" Then
+                                        ElseIf ExistsOnGoogle = True And mCompany <> "Microsoft Corporation" Then
                                             item2.SubItems.Add("High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.Red
                                         ElseIf mScore >= 6 Then
@@ -564,7 +563,7 @@ Partial Public Class frmMain
                                         Keylogger = 0
                                         mScore = 0
                                         ExistsOnGoogle = False
-                                        amFile = ""
+                                        mCompany = ""
                                         strFileName = ""
                                         Application.DoEvents()
                                     End If
