@@ -65,56 +65,55 @@ Partial Public Class frmMain
         Application.DoEvents()
         Dim pathtemp As String
         Dim apppath As String
-        Dim appname As String
-        Dim appicon As String
-        Dim appicon2 As String
-        Dim myD As String
-        Dim temp() As String
-        ReDim temp(500)
+        Dim apptitle As String
+        Dim appmodule As String
+        Dim appshortname As String
+        Dim lvpath() As String
+        ReDim lvpath(500)
 
         For Each p As Process In Process.GetProcesses
 
             Try
-                myD = ""
-                appname = ""
-                appicon = ""
+                apppath = ""
+                apptitle = ""
+                appmodule = ""
                 ' Reading MainModule throws for System and Idle, so these placeholders survive
                 ' when the assignments below fail into the empty Catch.
                 If p.ProcessName = "System" Or p.Id = 4 Then
-                    myD = "System"
-                    appicon = "System"
+                    apppath = "System"
+                    appmodule = "System"
                 End If
                 If p.ProcessName = "Idle" Or p.Id = 0 Then
-                    myD = "Idle"
-                    appicon = "Idle"
+                    apppath = "Idle"
+                    appmodule = "Idle"
                 End If
-                myD = p.MainModule.FileName
+                apppath = p.MainModule.FileName
                 ' "\??\" is the NT object prefix. Removing it gives a path that the file APIs and
                 ' icon extraction accept.
-                myD = Replace(myD, "\??\", "")
-                appname = p.MainWindowTitle
-                appicon = p.MainModule.ModuleName
+                apppath = Replace(apppath, "\??\", "")
+                apptitle = p.MainWindowTitle
+                appmodule = p.MainModule.ModuleName
 
             Catch
             End Try
-            myicon = ExtractIcon(IntPtr.Zero, myD, 0)
+            myicon = ExtractIcon(IntPtr.Zero, apppath, 0)
             If myicon <> 0 Then
                 Dim mybit As Bitmap
                 mybit = Icon.FromHandle(myicon).ToBitmap
                 ImageList1.Images.Add(mybit)
                 DestroyIcon(myicon)
                 ImageList1.Images(ImageList1.Images.Count - 1).Tag = lvTemp.Items.Count
-                ' temp holds each path at the same index as its image in ImageList1, and is later
+                ' lvpath holds each path at the same index as its image in ImageList1, and is later
                 ' passed to findexenames together with a path.
-                temp(ImageList1.Images.Count - 1) = myD
+                lvpath(ImageList1.Images.Count - 1) = apppath
 
                 peTopItem = lvTemp.Items.Add(CStr(p.Id))
                 lvTemp.Items(lvTemp.Items.Count - 1).ImageIndex = ImageList1.Images.Count - 1
             Else
                 peTopItem = lvTemp.Items.Add(CStr(p.Id))
-                If myD <> "" And File.Exists(myD) = True Then
+                If apppath <> "" And File.Exists(apppath) = True Then
                     Dim tempString As String
-                    tempString = FileVersionInfo.GetVersionInfo(myD).CompanyName
+                    tempString = FileVersionInfo.GetVersionInfo(apppath).CompanyName
                     ' When no icon could be extracted, files published by Microsoft, and the
                     ' System and Idle processes, get image 0.
                     If InStr(tempString, "Microsoft") <> 0 Or p.Id = 4 Or p.Id = 0 Then
@@ -127,15 +126,15 @@ Partial Public Class frmMain
                 End If
             End If
             peTopItem.SubItems.Add(CStr(p.Id))
-            appicon2 = Path.GetFileNameWithoutExtension(appicon)
-            If appicon2 = "" Then
+            appshortname = Path.GetFileNameWithoutExtension(appmodule)
+            If appshortname = "" Then
                 Try
-                    appicon2 = p.ProcessName
+                    appshortname = p.ProcessName
                 Catch
                 End Try
             End If
-            peTopItem.SubItems.Add(myD)
-            peTopItem.SubItems.Add(appicon)
+            peTopItem.SubItems.Add(apppath)
+            peTopItem.SubItems.Add(appmodule)
 
 
         Next
@@ -150,13 +149,13 @@ Partial Public Class frmMain
         skip = False
         Dim copySearch As Boolean
         copySearch = False
-        Dim lookAt As Boolean
-        lookAt = False
-        Dim search As Boolean
-        search = False
+        Dim ExistsOnYahoo As Boolean
+        ExistsOnYahoo = False
+        Dim ExistsOnGoogle As Boolean
+        ExistsOnGoogle = False
 
         Dim risk As Integer
-        Dim pathtemp2 As String
+        Dim appcompany As String
         Dim progDesc As String
         Dim temp2 As String
         ' A module without a file (Mono lists its assemblies as "[In Memory] name") ends this
@@ -164,8 +163,8 @@ Partial Public Class frmMain
         Try
             For Each mod1 As ProcessModule In Process.GetCurrentProcess.Modules
                 pathtemp = Replace(mod1.FileName, "\??\", "")
-                pathtemp2 = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
-                If InStr(pathtemp2, "Microsoft") = 0 And InStr(pathtemp2, "My Privacy Tools") = 0 And InStr(pathtemp2, "Hide-My-IP.com") = 0 And mod1.ModuleName <> "fsButton.dll" Then
+                appcompany = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
+                If InStr(appcompany, "Microsoft") = 0 And InStr(appcompany, "My Privacy Tools") = 0 And InStr(appcompany, "Hide-My-IP.com") = 0 And mod1.ModuleName <> "fsButton.dll" Then
                     temp2 = temp2 + mod1.FileName + ";"
                 End If
             Next
@@ -200,14 +199,14 @@ Partial Public Class frmMain
                                     ' requests. It also lets other button handlers run in the
                                     ' middle of a scan.
                                     Application.DoEvents()
-                                    lookAt = False
-                                    search = False
+                                    ExistsOnYahoo = False
+                                    ExistsOnGoogle = False
                                     risk = 0
                                     pathtemp = Replace(mod1.FileName, "\??\", "")
-                                    pathtemp2 = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
+                                    appcompany = FileVersionInfo.GetVersionInfo(pathtemp).CompanyName
                                     If Process.GetCurrentProcess.Id = prc.Id Then
-                                        If InStr(pathtemp2, "Microsoft") <> 0 Or _
-                                                mod1.ModuleName = "fsButton.dll" Or pathtemp2 = "My Privacy Tools, Inc." Or pathtemp2 = "Hide-My-IP.com" Then
+                                        If InStr(appcompany, "Microsoft") <> 0 Or _
+                                                mod1.ModuleName = "fsButton.dll" Or appcompany = "My Privacy Tools, Inc." Or appcompany = "Hide-My-IP.com" Then
                                         Else
                                             'add it to the temp string
                                             temp2 = temp2 + mod1.ModuleName + ";"
@@ -215,14 +214,14 @@ Partial Public Class frmMain
                                     End If
 
 
-                                    If InStr(pathtemp2, "Microsoft") <> 0 Or _
-                                        InStr(pathtemp2, "Mozilla") <> 0 Or InStr(pathtemp2, "Norton") <> 0 Or InStr(pathtemp2, "Yahoo") <> 0 _
-                                        Or mod1.ModuleName = "fsButton.dll" Or pathtemp2 = "My Privacy Tools, Inc." Or pathtemp2 = "Hide-My-IP.com" _
+                                    If InStr(appcompany, "Microsoft") <> 0 Or _
+                                        InStr(appcompany, "Mozilla") <> 0 Or InStr(appcompany, "Norton") <> 0 Or InStr(appcompany, "Yahoo") <> 0 _
+                                        Or mod1.ModuleName = "fsButton.dll" Or appcompany = "My Privacy Tools, Inc." Or appcompany = "Hide-My-IP.com" _
                                               Or InStr(mod1.ModuleName, "SOUNDMAN") <> 0 Then
                                         risk = 0
                                     ElseIf InStr(LCase(pathtemp), ".dll") = 0 Or Process.GetCurrentProcess.Id = prc.Id Then
 
-                                        Dim datetemp As String
+                                        Dim filesize As Integer
 
                                         ' Risk starts at 1 when any of these version fields is
                                         ' filled, and at 0 otherwise.
@@ -232,9 +231,9 @@ Partial Public Class frmMain
                                         End If
                                         progDesc = FileVersionInfo.GetVersionInfo(pathtemp).FileDescription
 
-                                        datetemp = CStr(FileLen(pathtemp))
+                                        filesize = FileLen(pathtemp)
                                         ' FileLen is in bytes, so files under 50000 bytes add 3.
-                                        If CInt(datetemp) < 50000 Then risk = risk + 3
+                                        If filesize < 50000 Then risk = risk + 3
 
                                         ' A process with no main window title adds 2.
                                         If prc.MainWindowTitle = "" Then
@@ -244,26 +243,26 @@ Partial Public Class frmMain
                                         ' paths is a ";"-separated list that starts with ";".
                                         ' Because of this check, each file path is scored and
                                         ' listed once, even when several processes load it.
-                                        If InStr(paths, pathtemp) = 0 And pathtemp2 <> "Hide-My-IP.com" Then
+                                        If InStr(paths, pathtemp) = 0 And appcompany <> "Hide-My-IP.com" Then
 
                                             Dim companyQuery As String = ""
                                             Dim findstring As String
-                                            Dim temptemp As String
+                                            Dim pagetext As String
 
                                             ' %22 is a URL-encoded double quote, so the publisher
                                             ' is searched as an exact phrase.
-                                            If pathtemp2 <> "" Then
-                                                companyQuery = "+%22" + Uri.EscapeDataString(pathtemp2) + "%22"
+                                            If appcompany <> "" Then
+                                                companyQuery = "+%22" + Uri.EscapeDataString(appcompany) + "%22"
                                             End If
-                                            temptemp = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + _
+                                            pagetext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" + _
                                                                         Uri.EscapeDataString(mod1.ModuleName) + companyQuery)
 
 
-                                            If InStr(temptemp, "symantec.com") <> 0 Or _
-                                            InStr(temptemp, "vil.nai.com") <> 0 Or _
-                                            InStr(temptemp, "sophos.com") <> 0 Then
+                                            If InStr(pagetext, "symantec.com") <> 0 Or _
+                                            InStr(pagetext, "vil.nai.com") <> 0 Or _
+                                            InStr(pagetext, "sophos.com") <> 0 Then
 
-                                                search = True
+                                                ExistsOnGoogle = True
 
 
                                                 ' This adds 7 only when symantec.com appears
@@ -271,11 +270,11 @@ Partial Public Class frmMain
                                                 ' other mix adds 2. Example: a small windowless file
                                                 ' with version info scores 1+3+2 = 6, and one site
                                                 ' lifts it to 8.
-                                                If InStr(temptemp, "symantec.com") <> 0 And _
-                                                InStr(temptemp, "vil.nai.com") <> 0 Then
+                                                If InStr(pagetext, "symantec.com") <> 0 And _
+                                                InStr(pagetext, "vil.nai.com") <> 0 Then
                                                     risk = risk + 7
-                                                ElseIf InStr(temptemp, "symantec.com") <> 0 And _
-                                                InStr(temptemp, "sophos.com") <> 0 Then
+                                                ElseIf InStr(pagetext, "symantec.com") <> 0 And _
+                                                InStr(pagetext, "sophos.com") <> 0 Then
                                                     risk = risk + 7
                                                 Else
                                                     risk = risk + 2
@@ -286,39 +285,39 @@ Partial Public Class frmMain
                                             ' This second search uses the full path, not the
                                             ' module name.
                                             If risk < 10 Then
-                                                temptemp = GetPageHTTP("http://search.yahoo.com/search?" +
+                                                pagetext = GetPageHTTP("http://search.yahoo.com/search?" +
                                                                        "p=" + Uri.EscapeDataString(pathtemp) + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
 
 
-                                                If InStr(temptemp, "symantec.com") <> 0 Or _
-                                                InStr(temptemp, "vil.nai.com") <> 0 Or _
-                                                InStr(temptemp, "sophos.com") <> 0 Then
-                                                    lookAt = True
+                                                If InStr(pagetext, "symantec.com") <> 0 Or _
+                                                InStr(pagetext, "vil.nai.com") <> 0 Or _
+                                                InStr(pagetext, "sophos.com") <> 0 Then
+                                                    ExistsOnYahoo = True
 
                                                     risk = risk + 7
                                                 End If
 
                                             End If
-                                            Row = lvMain.Items.Add(mod1.ModuleName, findexenames(pathtemp, temp))
+                                            Row = lvMain.Items.Add(mod1.ModuleName, findexenames(pathtemp, lvpath))
                                             ' Tag keeps the process Id. The close button uses it
                                             ' to end the process and drop every row of that
                                             ' process.
                                             lvMain.Items(lvMain.Items.Count - 1).Tag = prc.Id
                                             Row.SubItems.Add(progDesc)
-                                            Row.SubItems.Add(pathtemp2)
+                                            Row.SubItems.Add(appcompany)
                                             ' High Risk needs three things at once: a risk of at
                                             ' least 7, hits from both searches, and a file under
                                             ' 3,000,000 bytes. The second search runs only while
                                             ' risk is below 10. So a score of 1+3+2+7 = 13 from
-                                            ' the first search alone leaves lookAt False, and the
+                                            ' the first search alone leaves ExistsOnYahoo False, and the
                                             ' row ends at Caution.
-                                            If risk >= 7 And lookAt = True And search = True And CInt(datetemp) < 3000000 Then
+                                            If risk >= 7 And ExistsOnYahoo = True And ExistsOnGoogle = True And filesize < 3000000 Then
                                                 Row.SubItems.Add("High Risk")
                                                 lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.Red
                                             ElseIf risk >= 7 Then
                                                 Row.SubItems.Add("Caution")
                                                 lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.OrangeRed
-                                            ElseIf risk >= 4 Or (risk < 4 And pathtemp2 = "") Then
+                                            ElseIf risk >= 4 Or (risk < 4 And appcompany = "") Then
                                                 Row.SubItems.Add("Medium Risk")
                                                 lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.Orange
                                             ElseIf risk <= 1 Then
@@ -331,7 +330,7 @@ Partial Public Class frmMain
                                             Row.SubItems.Add(pathtemp)
                                             paths = paths + pathtemp + ";"
                                             copySearch = False
-                                            pathtemp2 = ""
+                                            appcompany = ""
                                             pathtemp = ""
                                             Application.DoEvents()
                                         End If
