@@ -112,7 +112,7 @@ Partial Public Class frmMain
         Dim tCount As Integer = 0
         Dim mBadProcesses As Boolean = False
         Dim Bad_UserProgram2 As Boolean = False
-        Dim ytfound As Boolean = False
+        Dim ExistsOnYahoo As Boolean = False
         Dim ExistsOnGoogle As Boolean = False
         Dim Processes() As Process
         Processes = Process.GetProcesses
@@ -135,7 +135,7 @@ Partial Public Class frmMain
                         If PR.HasExited = False Then
                             With mModule
                                 Application.DoEvents()
-                                ytfound = False
+                                ExistsOnYahoo = False
                                 ExistsOnGoogle = False
                                 Dim mScore As Integer = 0
                                 amFile = Replace(.FileName, "\??\", "")
@@ -184,7 +184,7 @@ Partial Public Class frmMain
                                         If mScore < 10 Then
                                             strData = GetPageHTTP("http://search.yahoo.com/search?p=" + Uri.EscapeDataString(amFile) + "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                             If InStr(strData, "symantec.com") <> 0 Or InStr(strData, "vil.nai.com") <> 0 Or InStr(strData, "sophos.com") <> 0 Then
-                                                ytfound = True
+                                                ExistsOnYahoo = True
                                                 mScore += 7
                                             End If
 
@@ -195,14 +195,14 @@ Partial Public Class frmMain
                                         Dim item2 As ListViewItem = lvMain.Items.Add(.ModuleName, findexenames(amFile, lvpath))
                                         item2.SubItems.Add(mCompany)
                                         item2.SubItems.Add(amFile)
-                                        ' High Risk needs both ytfound and ExistsOnGoogle. The
+                                        ' High Risk needs both ExistsOnYahoo and ExistsOnGoogle. The
                                         ' Yahoo query only runs while mScore is below 10, so a
                                         ' Google hit worth 7 on a file that already scored 3 or
                                         ' more (3+7=10) can never reach High. Example: small file
                                         ' (+3), no window (+2) and one Google site (+2) make 7; a
                                         ' Yahoo hit (+7) makes 14, and if the file is under
                                         ' 3,000,000 bytes the row is High.
-                                        If mScore >= 7 And ytfound = True And ExistsOnGoogle = True And mFileLen < 3000000 Then
+                                        If mScore >= 7 And ExistsOnYahoo = True And ExistsOnGoogle = True And mFileLen < 3000000 Then
                                             item2.SubItems.Add("High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = System.Drawing.Color.Red
                                         ElseIf mScore >= 7 Then

@@ -191,8 +191,8 @@ Partial Public Class frmMain
         Dim x2 As Integer = 0
         Dim aprocessexited As Boolean = False
         Dim ishidden As Boolean = False
-        Dim bopenedinNAV As Boolean = False
-        Dim bgoogled As Boolean = False
+        Dim ExistsOnYahoo As Boolean = False
+        Dim ExistsOnGoogle As Boolean = False
         For Each prc As Process In System.Diagnostics.Process.GetProcesses
             aprocessexited = False
             Try
@@ -218,8 +218,8 @@ Partial Public Class frmMain
                             With m
                                 ' Keeps the form responsive between the slow web lookups.
                                 Application.DoEvents()
-                                bopenedinNAV = False
-                                bgoogled = False
+                                ExistsOnYahoo = False
+                                ExistsOnGoogle = False
                                 Dim riskfactor As Integer = 0
 
                                 Dim thepath As String
@@ -265,18 +265,18 @@ Partial Public Class frmMain
                                         ' appended.
                                         If thecompanyname <> "" Then companyQuery = "+%22" & Uri.EscapeDataString(thecompanyname) & "%22"
 
-                                        Dim oldtext As String
-                                        oldtext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & Uri.EscapeDataString(.ModuleName) & companyQuery)
-                                        If InStr(oldtext, "symantec.com") <> 0 Or InStr(oldtext, "vil.nai.com") <> 0 Or InStr(oldtext, "sophos.com") <> 0 Then
-                                            bgoogled = True
+                                        Dim pagetext As String
+                                        pagetext = GetPageHTTP("http://www.google.com/search?num=50&hl=en&q=" & Uri.EscapeDataString(.ModuleName) & companyQuery)
+                                        If InStr(pagetext, "symantec.com") <> 0 Or InStr(pagetext, "vil.nai.com") <> 0 Or InStr(pagetext, "sophos.com") <> 0 Then
+                                            ExistsOnGoogle = True
 
                                             ' A hit on symantec.com plus either other site adds 7.
                                             ' A hit on a single site adds 2.
-                                            If InStr(oldtext, "symantec.com") <> 0 And InStr(oldtext, "vil.nai.com") <> 0 Then
+                                            If InStr(pagetext, "symantec.com") <> 0 And InStr(pagetext, "vil.nai.com") <> 0 Then
                                                 riskfactor = riskfactor + 7
 
 
-                                            ElseIf InStr(oldtext, "symantec.com") <> 0 And InStr(oldtext, "sophos.com") <> 0 Then
+                                            ElseIf InStr(pagetext, "symantec.com") <> 0 And InStr(pagetext, "sophos.com") <> 0 Then
                                                 riskfactor = riskfactor + 7
 
 
@@ -290,9 +290,9 @@ Partial Public Class frmMain
                                         ' from the checks and the first search alone never exceed
                                         ' 13.
                                         If riskfactor < 10 Then
-                                            oldtext = GetPageHTTP("http://search.yahoo.com/search?p=" & Uri.EscapeDataString(thepath) & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
-                                            If InStr(oldtext, "symantec.com") <> 0 Or InStr(oldtext, "vil.nai.com") <> 0 Or InStr(oldtext, "sophos.com") <> 0 Then
-                                                bopenedinNAV = True
+                                            pagetext = GetPageHTTP("http://search.yahoo.com/search?p=" & Uri.EscapeDataString(thepath) & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
+                                            If InStr(pagetext, "symantec.com") <> 0 Or InStr(pagetext, "vil.nai.com") <> 0 Or InStr(pagetext, "sophos.com") <> 0 Then
+                                                ExistsOnYahoo = True
                                                 riskfactor = riskfactor + 7
                                             End If
                                         End If
@@ -307,10 +307,10 @@ Partial Public Class frmMain
                                         lvItem.SubItems.Add(thepath)
 
 
-                                        ' The second search adds 7 whenever bopenedinNAV is set,
+                                        ' The second search adds 7 whenever ExistsOnYahoo is set,
                                         ' so High Risk in practice needs hits in both searches and
                                         ' a file smaller than 3000000 bytes.
-                                        If riskfactor >= 7 And bopenedinNAV = True And bgoogled = True And lengthofasm < 3000000 Then
+                                        If riskfactor >= 7 And ExistsOnYahoo = True And ExistsOnGoogle = True And lengthofasm < 3000000 Then
                                             lvItem.SubItems.Add("High Risk")
                                             lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.Red
 
