@@ -273,7 +273,7 @@ Partial Public Class frmMain
         Dim Item As ListViewItem
         Dim FilePath As String = ""
         Dim wintitle As String = ""
-        Dim shotname As String = ""
+        Dim shortname As String = ""
         Dim iconkeys(500) As String
         Dim TempArray As String() = {}
 
@@ -281,7 +281,7 @@ Partial Public Class frmMain
 
         Dim startFOUND As Boolean
         Dim pathname As String
-        Dim QuickFile As String
+        Dim strCompany As String
         Dim filedesc As String
         Dim procFile As String
 
@@ -306,24 +306,24 @@ Partial Public Class frmMain
             Try
                 FilePath = ""
                 wintitle = ""
-                shotname = ""
+                shortname = ""
                 ' These fallbacks are set before MainModule is read, because that call throws
                 ' for protected processes; they survive only when it throws, otherwise the
                 ' lines below overwrite them.
                 If pro.ProcessName = "System" Or pro.Id = 4 Then
                     FilePath = "System"
-                    shotname = "System"
+                    shortname = "System"
                 End If
                 If pro.ProcessName = "Idle" Or pro.Id = 0 Then
                     FilePath = "Idle"
-                    shotname = "Idle"
+                    shortname = "Idle"
                 End If
                 FilePath = pro.MainModule.FileName
                 ' Drops the native "\??\" prefix some module paths carry, so File.Exists and
                 ' ExtractIcon get an ordinary path.
                 FilePath = Replace(FilePath, "\??\", "")
                 wintitle = pro.MainWindowTitle
-                shotname = pro.MainModule.ModuleName
+                shortname = pro.MainModule.ModuleName
 
             Catch
                 ' do nothing on errors
@@ -361,9 +361,9 @@ Partial Public Class frmMain
             End If
             Item.SubItems.Add(pro.Id)
 
-            ' An empty shotname (module unreadable) gives "", so the process name is used
+            ' An empty shortname (module unreadable) gives "", so the process name is used
             ' instead; "notepad.exe" gives "notepad".
-            Dim strFile As String = Path.GetFileNameWithoutExtension(shotname)
+            Dim strFile As String = Path.GetFileNameWithoutExtension(shortname)
             If strFile = "" Then
                 strFile = pro.ProcessName
             End If
@@ -417,10 +417,10 @@ Partial Public Class frmMain
                     For p = 0 To lvTemp.Items.Count - 1
                         pathname = lvTemp.Items(p).SubItems(3).Text
                         If resultsaction(4) = lvTemp.Items(p).Text Then
-                            QuickFile = ""
+                            strCompany = ""
                             procFile = ""
                             If File.Exists(pathname) Then
-                                QuickFile = FileVersionInfo.GetVersionInfo(pathname).CompanyName
+                                strCompany = FileVersionInfo.GetVersionInfo(pathname).CompanyName
                                 filedesc = FileVersionInfo.GetVersionInfo(pathname).FileDescription
                                 If filedesc <> "" Then
                                     ' A file with a description shows as "Text Editor
@@ -445,7 +445,7 @@ Partial Public Class frmMain
                             Item.SubItems.Add(TempArray(0))
                             Item.SubItems.Add(TempArray(1))
                             Item.SubItems.Add(GetIPLocation(TempArray(0)))
-                            Item.SubItems.Add(QuickFile)
+                            Item.SubItems.Add(strCompany)
                             Item.SubItems.Add(lvTemp.Items(p).SubItems(3).Text)
                         End If
                     Next
