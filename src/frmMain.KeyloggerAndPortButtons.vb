@@ -16,8 +16,8 @@ Partial Public Class frmMain
         Dim item As ListViewItem
         Dim process As Process
         Dim theprocessname As String
-        Dim thesheetname As String
-        Dim theprocesstitle As String
+        Dim thewindowtitle As String
+        Dim themodulename As String
         Dim processes() As Process
         Dim procstatus As Boolean
         Dim dontscan As String
@@ -34,11 +34,11 @@ Partial Public Class frmMain
             .View = View.Details
         End With
         Dim exenames(500) As String
-        Dim thevirus As Integer
-        thevirus = 0
+        Dim Keylogger As Integer
+        Keylogger = 0
         procstatus = False
-        Dim MicrosoftFound As Boolean
-        MicrosoftFound = False
+        Dim ExistsOnGoogle As Boolean
+        ExistsOnGoogle = False
         Dim system32dir As String
         system32dir = Environment.SystemDirectory()
 
@@ -178,22 +178,22 @@ Partial Public Class frmMain
         For Each process In Process.GetProcesses()
             Try
                 theprocessname = ""
-                thesheetname = ""
-                theprocesstitle = ""
+                thewindowtitle = ""
+                themodulename = ""
                 If process.ProcessName = "System" Or process.Id = 4 Then
                     theprocessname = "System"
-                    theprocesstitle = "System"
+                    themodulename = "System"
                 End If
                 If process.ProcessName = "Idle" Or process.Id = 0 Then
                     theprocessname = "Idle"
-                    theprocesstitle = "Idle"
+                    themodulename = "Idle"
                 End If
                 ' For System and Idle, MainModule throws. The names set above then survive
                 ' into the Catch. For other processes these lines overwrite them.
                 theprocessname = process.MainModule.FileName
                 theprocessname = Replace(theprocessname, "\??\", "")
-                thesheetname = process.MainWindowTitle
-                theprocesstitle = process.MainModule.ModuleName
+                thewindowtitle = process.MainWindowTitle
+                themodulename = process.MainModule.ModuleName
             Catch
             End Try
             myicon = ExtractIcon(IntPtr.Zero, theprocessname, 0)
@@ -224,12 +224,12 @@ Partial Public Class frmMain
             ' SubItems(2) and the module name as SubItems(3). The port scan reads SubItems(2)
             ' and SubItems(3) by position.
             item.SubItems.Add(process.Id)
-            Dim exefilename As String = System.IO.Path.GetFileNameWithoutExtension(theprocesstitle)
+            Dim exefilename As String = System.IO.Path.GetFileNameWithoutExtension(themodulename)
             If exefilename = "" Then
                 exefilename = process.ProcessName
             End If
             item.SubItems.Add(theprocessname)
-            item.SubItems.Add(theprocesstitle)
+            item.SubItems.Add(themodulename)
         Next
         ' This is a fresh snapshot, so processes listed above may have exited or new ones
         ' appeared.
@@ -275,15 +275,15 @@ Partial Public Class frmMain
                                             ' A value of 1 marks a DLL hit and 2 an EXE hit.
                                             ' Only whether it is nonzero is tested below, and it
                                             ' is reset after each reported module.
-                                            thevirus = 1
+                                            Keylogger = 1
                                         End If
                                     ElseIf InStr(LCase(modFileName), ".exe") Then
 
                                         If (FindTextFile(modFileName, "GetAsyncKeyState") Or FindTextFile(modFileName, "GetKeyState")) And FindTextFile(modFileName, "Timer") Then
-                                            thevirus = 2
+                                            Keylogger = 2
                                         End If
                                     End If
-                                    If thevirus <> 0 Then
+                                    If Keylogger <> 0 Then
                                         If InStr(dontscan, modFileName) = 0 Then
 
                                             Dim Thesource As String
@@ -291,12 +291,12 @@ Partial Public Class frmMain
                                             ' Module names shorter than 6 characters never count
                                             ' as confirmed from the Google hits.
                                             If Len(.ModuleName) >= 6 And (InStr(Thesource, "symantec.com") <> 0 Or InStr(Thesource, "vil.nai.com") <> 0 Or InStr(Thesource, "sophos.com")) Then
-                                                MicrosoftFound = True
+                                                ExistsOnGoogle = True
                                             End If
                                             item = lvMain.Items.Add(.ModuleName, findexenames(modFileName, exenames))
                                             item.SubItems.Add(actualcompany)
                                             item.SubItems.Add(modFileName)
-                                            If MicrosoftFound Then
+                                            If ExistsOnGoogle Then
                                                 item.SubItems.Add("Confirmed High Risk")
                                                 lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.Red
 
@@ -310,7 +310,7 @@ Partial Public Class frmMain
                                                 ElseIf Len(Thesource) > 9000 Then
                                                     Thesource = GetPageHTTP("http://search.yahoo.com/search?p=" & Uri.EscapeDataString(modFileName) & "&fr=yfp-t-501&toggle=1&cop=mss&ei=UTF-8")
                                                     If InStr(Thesource, "symantec.com") <> 0 Or InStr(Thesource, "vil.nai.com") <> 0 Or InStr(Thesource, "sophos.com") <> 0 Then
-                                                        MicrosoftFound = True
+                                                        ExistsOnGoogle = True
                                                         item.SubItems.Add("Confirmed High Risk")
                                                         lvMain.Items(lvMain.Items.Count - 1).ForeColor = Color.Red
                                                     ElseIf Len(Thesource) > 50000 Then 'yahoo page length
@@ -328,8 +328,8 @@ Partial Public Class frmMain
                                             ' being reported again for another process. The
                                             ' match is a substring test.
                                             dontscan = dontscan & modFileName & ";"
-                                            thevirus = 0
-                                            MicrosoftFound = False
+                                            Keylogger = 0
+                                            ExistsOnGoogle = False
                                             actualcompany = ""
                                             modFileName = ""
                                             Application.DoEvents()
@@ -423,27 +423,27 @@ Partial Public Class frmMain
         End With
         Dim exenames(500) As String
         Dim item As ListViewItem
-        Dim thesheetname As String
-        Dim theprocesstitle As String
+        Dim thewindowtitle As String
+        Dim themodulename As String
         Dim theprocessname As String
         Dim process As Process
         For Each process In Process.GetProcesses()
             Try
                 theprocessname = ""
-                thesheetname = ""
-                theprocesstitle = ""
+                thewindowtitle = ""
+                themodulename = ""
                 If process.ProcessName = "System" Or process.Id = 4 Then
                     theprocessname = "System"
-                    theprocesstitle = "System"
+                    themodulename = "System"
                 End If
                 If process.ProcessName = "Idle" Or process.Id = 0 Then
                     theprocessname = "Idle"
-                    theprocesstitle = "Idle"
+                    themodulename = "Idle"
                 End If
                 theprocessname = process.MainModule.FileName
                 theprocessname = Replace(theprocessname, "\??\", "")
-                thesheetname = process.MainWindowTitle
-                theprocesstitle = process.MainModule.ModuleName
+                thewindowtitle = process.MainWindowTitle
+                themodulename = process.MainModule.ModuleName
             Catch
             End Try
             myicon = ExtractIcon(IntPtr.Zero, theprocessname, 0)
@@ -468,12 +468,12 @@ Partial Public Class frmMain
                 End If
             End If
             item.SubItems.Add(process.Id)
-            Dim exefilename As String = System.IO.Path.GetFileNameWithoutExtension(theprocesstitle)
+            Dim exefilename As String = System.IO.Path.GetFileNameWithoutExtension(themodulename)
             If exefilename = "" Then
                 exefilename = process.ProcessName
             End If
             item.SubItems.Add(theprocessname)
-            item.SubItems.Add(theprocesstitle)
+            item.SubItems.Add(themodulename)
         Next
         Dim temp As Object
 
