@@ -9,11 +9,11 @@ Partial Public Class frmMain
         If theip = "127.0.0.1" Or theip.StartsWith("10.0.0.") Then Return "Local Computer"
         ' The cache is keyed by the exact IP text, and an empty value means the address has not
         ' been looked up yet.
-        Dim cach As String = globals.myAppSettings.getValue(theip)
+        Dim cached As String = globals.myAppSettings.getValue(theip)
         Dim pcountry, pregion, Area, tmp, page As String
-        If cach <> "" Then
+        If cached <> "" Then
             ' The cached text is the result as it was first returned, in whichever of its forms.
-            Return cach
+            Return cached
         End If
 
         page = GetPageHTTP("http://www.ip-adress.com/?_iq_=" & theip)
@@ -67,13 +67,13 @@ Partial Public Class frmMain
         If pcountry = "" Or Area = "" Then page = GetPageHTTP("http://www.ip2location.com/free.asp?ipaddresses=" & theip)
         If pcountry = "" And Len(page) > 1000 And InStr(page, "/images/country/") <> 0 And InStr(page, "</td><td nowrap align=center>") <> 0 Then
             tmp = Mid(page, InStr(page, "</td><td nowrap align=center>"))
-            Dim m6() As String = Split(tmp, "</td><td nowrap align=center>")
+            Dim cells() As String = Split(tmp, "</td><td nowrap align=center>")
             ' Cells are read at indexes 2 for country, 4 for region and 5 for city. A reply with
             ' fewer than six cells is passed over.
-            If UBound(m6) >= 5 Then
-                pregion = StrConv(m6(4), VbStrConv.ProperCase)
-                Area = StrConv(m6(5), VbStrConv.ProperCase)
-                pcountry = StrConv(m6(2), VbStrConv.ProperCase)
+            If UBound(cells) >= 5 Then
+                pregion = StrConv(cells(4), VbStrConv.ProperCase)
+                Area = StrConv(cells(5), VbStrConv.ProperCase)
+                pcountry = StrConv(cells(2), VbStrConv.ProperCase)
             End If
         End If
 
