@@ -568,7 +568,7 @@ Partial Public Class frmMain
     ''' Returns the text after the last backslash, or "" when there is none. Example:
     ''' "C:\Windows\x.exe" gives "x.exe".
     ''' </summary>
-    Private Function GetShortPath(ByVal thepath As String) As String
+    Private Function GetFileName(ByVal thepath As String) As String
         Try
             If InStrRev(thepath, "\") <> 0 Then
                 Return Mid(thepath, 1 + InStrRev(thepath, "\"))
